@@ -1,0 +1,99 @@
+Imports System.Collections.Concurrent
+Imports System.Text
+Imports System.Net.Sockets
+
+Public NotInheritable Class PathCommandHandler
+    Inherits ResponderBase
+
+#Region "Variables"
+    Private sessionVersion As Integer
+#End Region
+#Region "Properties"
+    Protected Overrides ReadOnly Property ListenPort As Integer
+        Get
+            Return 28900
+        End Get
+    End Property
+#End Region
+#Region "Methods"
+    Protected Overrides Sub Initialize()
+        sessionVersion = AppContext.lx.go.GetVersion()
+    End Sub
+    Protected Overrides Sub HandleConnection(ByVal connection As Object)
+        Dim client As ClientContext = CType(connection, ClientContext)
+
+        With client
+            .ng.Wait()
+
+            Dim keepOpen As Boolean = False, reportAddress As Boolean = False
+
+            If .nf = 0 Then
+                Dim s As String = EncodedStrings.LoadString(-503792259) & AppContext.lx.go.CreateToken(sessionVersion), data() As Byte = Encoding.UTF8.GetBytes(s)
+                keepOpen = .SendAsync(data, Nothing) = SocketError.Success
+            ElseIf .nf < 512 Then
+                Dim s As String = Encoding.UTF8.GetString(.ne, 0, .nf)
+                If s.EndsWith(EncodedStrings.LoadString(-503793021), StringComparison.Ordinal) Then
+                    Dim fields() As String = s.Split({"\"c}, StringSplitOptions.None)
+                    reportAddress = True
+
+                    Dim canParse As Boolean = (fields.Length And 1) = 1
+                    If Not canParse Then
+                        Dim emptyIndex As Integer = HelperUtilities.gq(fields, 1, String.Empty)
+                        If emptyIndex >= 0 Then
+                            For index As Integer = emptyIndex To UBound(fields)
+                                fields(index - 1) = fields(index)
+                            Next index
+                            ReDim Preserve fields(fields.Length - 2)
+                            canParse = True
+                        End If
+                    End If
+
+                    If canParse Then
+                        Dim accountIndex As Integer = HelperUtilities.gq(fields, 1, EncodedStrings.LoadString(-503793007))
+                        If accountIndex = -1 Then
+                            accountIndex = 0
+                        End If
+                        Dim playerIndex As Integer = HelperUtilities.gq(fields, 1, EncodedStrings.LoadString(-503792977))
+                        If playerIndex >= 0 AndAlso AppContext.lx.go.IsValidToken(sessionVersion, fields(playerIndex)) Then
+                            Dim responseIndex As Integer = HelperUtilities.gq(fields, playerIndex + 1, EncodedStrings.LoadString(-503792964))
+                            If responseIndex >= 0 Then
+                                Dim serverIndex As Integer = HelperUtilities.gq(fields, 1, EncodedStrings.LoadString(-503792951))
+                                If serverIndex >= 0 Then
+                                    Dim characterIndex As Integer = HelperUtilities.gq(fields, serverIndex + 1, EncodedStrings.LoadString(-503792344))
+                                    If characterIndex >= 0 Then
+                                        Dim cardIndex As Integer = HelperUtilities.gq(fields, characterIndex + 1, EncodedStrings.LoadString(-503792346))
+                                        If cardIndex >= 0 Then
+                                            Dim selection As Object = New String() {fields(serverIndex), fields(characterIndex), fields(cardIndex), fields(accountIndex)}
+                                            If AppContext.lx.go.Execute(ClientSessionStore.CommandKind.SelectServer, selection) > 0 Then
+                                                reportAddress = False
+                                                Dim reply() As Byte = CType(selection, Byte())
+                                                keepOpen = .SendAsync(reply, Nothing) = SocketError.Success
+                                            End If
+                                        End If
+                                    End If
+                                End If
+                            End If
+                        End If
+                    End If
+                Else
+                    keepOpen = .ReceiveAsync(New Byte(511) {}, Nothing) = SocketError.Success
+                End If
+            Else
+                reportAddress = True
+            End If
+
+            If reportAddress Then
+                AppContext.lx.gn.yo(.GetRemoteEndPoint().Address.ToString)
+            End If
+
+            If Not keepOpen Then
+                .Dispose()
+            End If
+
+            If Not .IsNotOpen() Then
+                .ng.Release()
+            End If
+        End With
+    End Sub
+#End Region
+End Class
