@@ -259,7 +259,7 @@ Partial Public NotInheritable Class ClientSessionStore
 		Return result
 	End Function
 
-	Protected Overrides Sub ReleaseResources(ByVal disposing As Boolean)
+	Protected Overrides Sub Release(ByVal disposing As Boolean)
 		If gate.CurrentCount = 0 Then gate.Release()
 		gate.Dispose()
 	End Sub

@@ -64,7 +64,7 @@ Public NotInheritable Class PathCommandHandler
                                         Dim cardIndex As Integer = HelperUtilities.gq(fields, characterIndex + 1, EncodedStrings.LoadString(-503792346))
                                         If cardIndex >= 0 Then
                                             Dim selection As Object = New String() {fields(serverIndex), fields(characterIndex), fields(cardIndex), fields(accountIndex)}
-                                            If AppContext.lx.go.Execute(ClientSessionStore.CommandKind.SelectServer, selection) > 0 Then
+                                            If AppContext.lx.go.Execute(ClientSessionStore.CommandKind.ListServers, selection) > 0 Then
                                                 reportAddress = False
                                                 Dim reply() As Byte = CType(selection, Byte())
                                                 keepOpen = .SendAsync(reply, Nothing) = SocketError.Success

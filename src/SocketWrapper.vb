@@ -987,7 +987,7 @@ Public Class SocketWrapper
     ''' <summary>
     ''' Stops further use of the component and deallocates resources.
     ''' </summary>
-    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+    Protected Overrides Sub Release(ByVal disposing As Boolean)
 
         '/// Early exit if an attempt is made to dispose the component more than once
         If (Interlocked.CompareExchange(_state, 1L, 2L) = 2L) Then

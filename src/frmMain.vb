@@ -449,7 +449,7 @@ Public Class frmMain
 		status.gm = currentSettings.ExtraArguments.Split(New String() {EncodedStrings.LoadString(-503799310)}, StringSplitOptions.RemoveEmptyEntries)
 		status.gn.sl = currentSettings.MaxPlayers
 		status.gn.sm = currentSettings.HeartbeatInterval
-		status.go.pc = currentSettings.ReconnectDelaySeconds
+		status.go.ExpirySeconds = currentSettings.ReconnectDelaySeconds
 
 		' write control settings to configuration object
 		Dim launch As LaunchState = AppContext.lv
