@@ -67,6 +67,7 @@ Public NotInheritable Class PathCommandHandler
                                             If AppContext.lx.go.Execute(ClientSessionStore.CommandKind.ListServers, selection) > 0 Then
                                                 reportAddress = False
                                                 Dim reply() As Byte = CType(selection, Byte())
+                                                .nf = 0
                                                 keepOpen = .SendAsync(reply, Nothing) = SocketError.Success
                                             End If
                                         End If

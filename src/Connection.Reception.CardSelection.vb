@@ -46,6 +46,7 @@ Public NotInheritable Class ServiceReplyHandler
                     Else
                         kind = ReplyKind.Welcome1
                     End If
+                    .nf = 0
                     keepOpen = .SendAsync(replies(kind), Nothing) = SocketError.Success
                 Else
                     AppContext.lx.gn.yo(.GetRemoteEndPoint().Address.ToString)
