@@ -26,11 +26,11 @@ Public NotInheritable Class EncryptedSession
 #Region "Methods"
     Public Sub Transform(ByRef cipher As CipherState, ByVal data() As Byte, ByVal offset As Integer, ByVal count As Integer)
         If cipher.IsInitialized Then
-            Do
+            Do While count > 0
                 ApplyKeystream(cipher, data, offset, 1)
                 offset += 1
                 count -= 1
-            Loop While count <> 0
+            Loop
         Else
             cipher.IsInitialized = True
             ApplyKeystream(cipher, data, offset, count)
@@ -65,7 +65,7 @@ Public NotInheritable Class EncryptedSession
     End Sub
     Private Sub ApplyKeystream(ByRef cipher As CipherState, ByVal data() As Byte, ByVal offset As Integer, ByVal count As Integer)
         Dim value As Integer
-        Do
+        Do While count > 0
             cipher.IndexI = (cipher.IndexI + 1) And 255
             value = cipher.SBox(cipher.IndexI)
             cipher.IndexJ = (cipher.IndexJ + value) And 255
@@ -78,7 +78,7 @@ Public NotInheritable Class EncryptedSession
             data(offset) = data(offset) Xor cipher.SBox(value)
             offset += 1
             count -= 1
-        Loop While count > 0
+        Loop
     End Sub
 #End Region
 #Region "Structures"

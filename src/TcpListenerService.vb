@@ -55,6 +55,7 @@ Public NotInheritable Class TcpListenerService
 
         If AppContext.lx.gn.so(address) Then
             AppContext.lx.gn.yo(address)
+            acceptedSocket.Close()
         ElseIf AppContext.lx.gn.sn(address) Then
             Dim session As New EncryptedSession(True)
             With session
@@ -75,6 +76,7 @@ Public NotInheritable Class TcpListenerService
             End With
         Else
             AppContext.lx.gn.yo(address)
+            acceptedSocket.Close()
         End If
 
         If Socket.AcceptAsync(Nothing, Nothing) <> SocketError.Success Then
