@@ -19,6 +19,7 @@ Public Class ChatTests
             Threading.Thread.Sleep(300)
             Assert.Equal(0L, AppContext.lx.gp.qk(Dispatcher.DispatchKind.RemoveSession, CObj(1L)))
             Send(second, secondKeys, "nobody" & vbLf)
+            Threading.Thread.Sleep(300)
 
             Using third As New Client(6667)
                 Dim thirdKeys As New EncryptedSession(True)
