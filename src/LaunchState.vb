@@ -1,5 +1,3 @@
-Imports System.Drawing
-
 ''' <summary>
 ''' The chosen program and the options the window hands to it.
 ''' </summary>
