@@ -94,8 +94,10 @@ Partial Public NotInheritable Class ClientSessionStore
 							Exit Select
 						End If
 					End If
-					Dim ticket As Ticket = tickets.Item(id)
-					If ticket.UserName.Equals(parts(1), StringComparison.Ordinal) Then
+					Dim ticket As Ticket = Nothing
+					If Not tickets.TryGetValue(id, ticket) Then
+						result = -1L
+					ElseIf ticket.UserName.Equals(parts(1), StringComparison.Ordinal) Then
 						If ticket.Email.Equals(parts(2), StringComparison.Ordinal) Then
 							result = Authenticate(parts, ticket, data)
 						Else
@@ -113,7 +115,7 @@ Partial Public NotInheritable Class ClientSessionStore
 						server = servers.Item(result)
 					Else
 						Dim port As Integer
-						If Int32.TryParse(fields(1), NumberStyles.None, CultureInfo.InvariantCulture, port) Then
+						If Int32.TryParse(fields(1), NumberStyles.None, CultureInfo.InvariantCulture, port) AndAlso port <= 65535 Then
 							Dim ip As IPAddress
 							ip = IPAddress.Parse(fields(0))
 							server = New ServerInfo()
@@ -192,7 +194,7 @@ Partial Public NotInheritable Class ClientSessionStore
 												stream.Write(server.Payload, 0, 6)
 											Else
 												stream.Write(server.Payload, 0, 5)
-												stream.WriteByte(CByte(server.Payload(5) + 1))
+												stream.WriteByte(server.Payload(5))
 											End If
 										End If
 									End If

@@ -63,7 +63,7 @@ Public NotInheritable Class EncodedStrings
             Case -503792027
                 Return " "
             ' Request end: 7 characters (Connection.Reception.CardSelection.vb:42 Substring(14,
-            ' Length - 21); ClientSessionStore.vb:201 writes 7 bytes of it), a key with an empty
+            ' Length - 21); ClientSessionStore.vb:203 writes 7 bytes of it), a key with an empty
             ' value so that a request splits into an odd number of fields.
             Case -503793021
                 Return "\" & Placeholder(id).Substring(0, 5) & "\"
@@ -71,21 +71,21 @@ Public NotInheritable Class EncodedStrings
             Case -503793195
                 Return "\" & Placeholder(id) & "\s\"
             ' Hex of at least 8 bytes whose first byte Xor &HEC is 7, the key length that
-            ' ClientSessionStore.vb:291-297 reads from it.
+            ' ClientSessionStore.vb:293-299 reads from it.
             Case -503799479
                 Return "EB50379947900000"
-            ' Hex: the list key (ClientSessionStore.vb:20, 216) and the chat salt
+            ' Hex: the list key (ClientSessionStore.vb:20, 218) and the chat salt
             ' (EncryptedSession.vb:19), 1 to 255 bytes; 5 keeps the key inside the 8-byte header.
             Case -503799435
                 Return "5037994350"
             ' Hex of what ClientSessionStore's encoder itself makes of a list with no server
-            ' (ClientSessionStore.vb:176 sends it as is).
+            ' (ClientSessionStore.vb:178 sends it as is).
             Case -503799458
                 Return "EB5037994790000083FD67DFE6CE8B"
             ' At least 16 UTF-8 bytes, the chat key (EncryptedSession.vb:19, 42).
             Case -503796106
                 Return Placeholder(id) & Placeholder(id)
-            ' The ":"c that PurgeServers rebuilds the server key with (ClientSessionStore.vb:109, 247).
+            ' The ":"c that PurgeServers rebuilds the server key with (ClientSessionStore.vb:111, 249).
             Case -503792159
                 Return ":"
         End Select

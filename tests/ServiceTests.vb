@@ -30,7 +30,7 @@ Public Class ServiceTests
             Dim empty() As Byte = HelperUtilities.ConvertHex(S(-503799458))
             Assert.Equal(plain.Length + 8, encoded.Length)
             Assert.Equal(empty.Take(8), encoded.Take(8))
-            For index As Integer = 0 To 4
+            For index As Integer = 0 To terminator.Length - 1
                 Assert.Equal(plain(index), encoded(8 + index) Xor empty(8 + index) Xor terminator(index))
             Next
 
