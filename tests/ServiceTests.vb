@@ -129,6 +129,9 @@ Public Class ServiceTests
             Using other As New Client(29900, "127.0.0.2")
                 Assert.Equal(String.Empty, other.Receive())
             End Using
+            Using chat As New Client(6667, "127.0.0.2")
+                Assert.Equal(String.Empty, chat.Receive())
+            End Using
             Assert.Equal(String.Empty, first.Ask("request" & RequestEnd))
         End Using
         Using again As New Client(29900)
