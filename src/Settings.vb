@@ -130,7 +130,7 @@ Partial Public NotInheritable Class IniFile
               hasSection = True
             Else
               ' The trailing part of a Section line could be a commentary.
-              Dim commentPos As Integer = line.IndexOf("]"c, 2)
+              Dim commentPos As Integer = line.IndexOf("]"c, Math.Min(2, line.Length))
               If (commentPos >= 2) Then
                 ' Text after the closing bracket is accepted only when it starts with the comment
                 ' marker; it then becomes the section's comment.
@@ -431,15 +431,22 @@ Partial Public NotInheritable Class IniFile
     Else
       ' The dictionary is rebuilt so the new key lands right after its section entry. Save writes
       ' entries in enumeration order, so the new setting appears first in its section, ahead of
-      ' older keys.
-      If Me.mSettings.ContainsKey(canonicSection) Then
+      ' older keys. The empty section has no entry: its new key lands ahead of the first section
+      ' line, or at the end when there is none.
+      If Me.mSettings.ContainsKey(canonicSection) OrElse section.Length = 0 Then
         Dim newSettings As New System.Collections.Generic.Dictionary(Of String, IniEntry)
         For Each setting As System.Collections.Generic.KeyValuePair(Of String, IniEntry) In Me.mSettings
+          If section.Length = 0 AndAlso setting.Value.IsSectionLine() AndAlso Not newSettings.ContainsKey(canonicKey) Then
+            newSettings.Add(canonicKey, New IniEntry(section, key, value, encoded, title))
+          End If
           newSettings.Add(setting.Key, setting.Value)
           If setting.Key.Equals(canonicSection, StringComparison.Ordinal) Then
             newSettings.Add(canonicKey, New IniEntry(section, key, value, encoded, title))
           End If
         Next
+        If Not newSettings.ContainsKey(canonicKey) Then
+          newSettings.Add(canonicKey, New IniEntry(section, key, value, encoded, title))
+        End If
         Me.mSettings = newSettings
       Else
         ' An unknown section is appended at the end with an empty comment, which keeps

@@ -41,10 +41,11 @@ Public Class GameFileTests
     <Fact>
     Public Sub IniFileKeepsGlobalSettingsAndComments()
         Dim fileName As String = Path.Combine(folder, "game" & S(-503799303))
-        File.WriteAllLines(fileName, {S(-503799310) & " note", S(-503799160) & S(-503798423) & "1", "Name" & S(-503798423) & "plain text"})
+        File.WriteAllLines(fileName, {S(-503799310) & " note", S(-503799160) & S(-503798423) & "1", "Name" & S(-503798423) & "plain text", S(-503799547) & "Video" & S(-503799523), "Width" & S(-503798423) & "640"})
         Dim settings As New IniFile()
         Assert.True(settings.Load(fileName))
         settings.SetValue(String.Empty, "Name", "other text", False)
+        settings.SetValue(String.Empty, "Added", "new text", False)
         Assert.True(settings.Save())
 
         Dim lines() As String = File.ReadAllLines(fileName)
@@ -54,12 +55,15 @@ Public Class GameFileTests
         Dim value As String = Nothing
         Assert.True(settings.TryGetValue(String.Empty, "Name", value, False))
         Assert.Equal("other text", value)
+        Assert.True(settings.TryGetValue(String.Empty, "Added", value, False))
+        Assert.Equal("new text", value)
+        Assert.True(settings.TryGetValue("Video", "Width", value, False))
     End Sub
 
     <Fact>
     Public Sub IniFileRefusesBadLinesAndDuplicateKeys()
         Dim section As String = S(-503799547) & "Video" & S(-503799523)
-        For Each badLine As String In {"no equals sign", "Width" & S(-503798423) & "wide", "Width" & S(-503798423) & "1"}
+        For Each badLine As String In {"no equals sign", "Width" & S(-503798423) & "wide", "Width" & S(-503798423) & "1", S(-503799547)}
             Dim fileName As String = Path.Combine(folder, "bad.ini")
             File.WriteAllLines(fileName, {section, "Width" & S(-503798423) & "640", badLine})
             Dim settings As New IniFile()
