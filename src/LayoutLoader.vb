@@ -1504,7 +1504,7 @@ Done:   Return result
         Public Overrides Function Size() As Integer
             Dim total As Integer
 
-            total = (4 + Me.Value.Length)
+            total = (4 + System.Text.Encoding.UTF8.GetByteCount(Me.Value))
 
             Return total
         End Function
@@ -1527,7 +1527,7 @@ Done:   Return result
         Public Overrides Sub Write(ByVal e As BinaryWriter)
             Dim count As Integer
 
-            count = Me.Value.Length
+            count = System.Text.Encoding.UTF8.GetByteCount(Me.Value)
             e.Write(count)
 
             If count > 0 Then

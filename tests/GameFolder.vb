@@ -14,14 +14,15 @@ Module GameFolder
     End Function
 
     ''' <summary>
-    ''' A layout file: header, one 4000-byte record, footer, five rectangles and one scene of five
-    ''' placements for each name given. Placement 4 of a scene gives the band size 700 x 60.
+    ''' A layout file: header, one 4000-byte record, footer, five rectangles (their names hold a
+    ''' letter of two UTF-8 bytes) and one scene of five placements for each name given.
+    ''' Placement 4 of a scene gives the band size 700 x 60.
     ''' </summary>
     Sub WriteLayout(ByVal fileName As String, ParamArray ByVal scenes() As String)
         Dim elements As New MemoryStream()
         Dim writer As New BinaryWriter(elements)
         For index As Integer = 1 To 5
-            WriteHead(writer, 25, "rect" & index)
+            WriteHead(writer, 25, "r" & ChrW(233) & "ct" & index)
             writer.Write(CUShort(100))
             writer.Write(CUShort(40))
             writer.Write(0UI)
@@ -66,8 +67,9 @@ Module GameFolder
         writer.Write(kind)
         writer.Write(0)
         writer.Write(0S)
-        writer.Write(name.Length)
-        writer.Write(Encoding.UTF8.GetBytes(name))
+        Dim bytes() As Byte = Encoding.UTF8.GetBytes(name)
+        writer.Write(bytes.Length)
+        writer.Write(bytes)
     End Sub
 
     ''' <summary>
