@@ -785,7 +785,7 @@ Public Class frmMain
 
 					' give option to kill the instance
 					If instanceFound Then
-						If MsgBox(appPath & EncodedStrings.LoadString(-503801995), MsgBoxStyle.OkCancel Or MsgBoxStyle.Critical Or MsgBoxStyle.Question) = MsgBoxResult.Ok Then
+						If MsgBox(appPath & EncodedStrings.LoadString(-503801995), MsgBoxStyle.OkCancel Or MsgBoxStyle.Question) = MsgBoxResult.Ok Then
 							For i As Integer = 0 To UBound(processes)
 								If Not processes(i) Is Nothing Then
 									Try
