@@ -46,10 +46,10 @@ Public NotInheritable Class EncodedStrings
             ' Completes a file-dialog Filter, description then pattern (frmMain.vb:1009).
             Case -503802780
                 Return Placeholder(id) & "|*"
-            ' IniFile: the trimmed characters hold no marker (Settings.vb:40); one-character
-            ' section start, section end equal to "]"c (Settings.vb:123-133) and quote
-            ' (Settings.vb:190, Substring(1, Length - 2)); "=" padded only with trimmed characters
-            ' (Settings.vb:389); the comment spacer only of trimmed characters (Settings.vb:352).
+            ' IniFile: the trimmed characters hold no marker (IniFile.vb:40); one-character
+            ' section start, section end equal to "]"c (IniFile.vb:123-133) and quote
+            ' (IniFile.vb:190, Substring(1, Length - 2)); "=" padded only with trimmed characters
+            ' (IniFile.vb:389); the comment spacer only of trimmed characters (IniFile.vb:352).
             Case -503798625
                 Return " " & vbTab
             Case -503799547
@@ -62,12 +62,12 @@ Public NotInheritable Class EncodedStrings
                 Return "="
             Case -503792027
                 Return " "
-            ' Request end: 7 characters (Connection.Reception.CardSelection.vb:42 Substring(14,
-            ' Length - 21); ClientSessionStore.vb:203 writes 7 bytes of it), a key with an empty
-            ' value so that a request splits into an odd number of fields.
+            ' Request end: 7 characters (ServiceReplyHandler.vb:42 Substring(14, Length - 21);
+            ' ClientSessionStore.vb:203 writes 7 bytes of it), a key with an empty value so that
+            ' a request splits into an odd number of fields.
             Case -503793021
                 Return "\" & Placeholder(id).Substring(0, 5) & "\"
-            ' 14 characters (Connection.Reception.CardSelection.vb:42 Substring(14, ...)).
+            ' 14 characters (ServiceReplyHandler.vb:42 Substring(14, ...)).
             Case -503793195
                 Return "\" & Placeholder(id) & "\s\"
             ' Hex of at least 8 bytes whose first byte Xor &HEC is 7, the key length that
