@@ -1,38 +1,38 @@
 ''' <summary>
-''' The program's shared parts: ly() makes them when the main window loads, lz() ends them when it
-''' closes.
+''' The program's shared parts: Initialize() makes them when the main window loads, Shutdown()
+''' ends them when it closes.
 ''' </summary>
 Public Module AppContext
 
 #Region "Variables"
     ''' <summary>Application name the settings are stored under.</summary>
-    Public lr As String
+    Public ApplicationName As String
     ''' <summary>Window title.</summary>
-    Public ls As String
-    ''' <summary>Whether the services write to the event log lu: only where its source is registered.</summary>
-    Public lt As Boolean
-    Public lu As EventLog
-    Public lv As LaunchState
-    Public lx As HelperUtilities
+    Public WindowTitle As String
+    ''' <summary>Whether the services write to ServiceLog: only where its source is registered.</summary>
+    Public UseEventLog As Boolean
+    Public ServiceLog As EventLog
+    Public Launch As LaunchState
+    Public Services As HelperUtilities
     Public Selector As RandomSource
 #End Region
 #Region "Methods"
-    Public Sub ly()
-        lr = My.Application.Info.ProductName
-        ls = My.Application.Info.Title
+    Public Sub Initialize()
+        ApplicationName = My.Application.Info.ProductName
+        WindowTitle = My.Application.Info.Title
         Try
-            lt = EventLog.SourceExists(lr)
+            UseEventLog = EventLog.SourceExists(ApplicationName)
         Catch
-            lt = False
+            UseEventLog = False
         End Try
-        lu = New EventLog() With {.Source = lr}
+        ServiceLog = New EventLog() With {.Source = ApplicationName}
         Selector = New RandomSource()
-        lv = New LaunchState()
-        lx = New HelperUtilities()
+        Launch = New LaunchState()
+        Services = New HelperUtilities()
     End Sub
-    Public Sub lz()
-        lx.Dispose()
-        lu.Dispose()
+    Public Sub Shutdown()
+        Services.Dispose()
+        ServiceLog.Dispose()
     End Sub
 #End Region
 End Module

@@ -64,7 +64,7 @@ Public NotInheritable Class ServiceQueryHandler
                                     If extraIndex >= 0 Then
                                         reportAddress = False
                                         Dim credentials As Object = New String() {fields(userIndex), fields(passwordIndex), fields(extraIndex)}
-                                        Dim accountId As Long = AppContext.lx.go.Execute(ClientSessionStore.CommandKind.Register, credentials)
+                                        Dim accountId As Long = AppContext.Services.go.Execute(ClientSessionStore.CommandKind.Register, credentials)
                                         If accountId > 0 Then
                                             Dim reply As String = EncodedStrings.LoadString(-503793449) & accountId & EncodedStrings.LoadString(-503793413) & accountId & EncodedStrings.LoadString(-503792913)
                                             Dim data() As Byte = Encoding.UTF8.GetBytes(reply)
@@ -100,7 +100,7 @@ Public NotInheritable Class ServiceQueryHandler
                                             Dim domain As String = fields(mailIndex).Substring(atIndex + 1)
                                             Dim mailbox As String = fields(mailIndex).Substring(0, atIndex)
                                             Dim account As Object = New String() {fields(passwordIndex), domain, mailbox, sessionKeys(0), fields(secretIndex), fields(nameIndex)}
-                                            Dim accountId As Long = AppContext.lx.go.Execute(ClientSessionStore.CommandKind.Login, account)
+                                            Dim accountId As Long = AppContext.Services.go.Execute(ClientSessionStore.CommandKind.Login, account)
                                             If accountId > 0 Then
                                                 Dim builder As New StringBuilder(512)
                                                 builder.Append(EncodedStrings.LoadString(-503793600))
@@ -153,7 +153,7 @@ Public NotInheritable Class ServiceQueryHandler
             End If
 
             If reportAddress Then
-                AppContext.lx.gn.yo(.GetRemoteEndPoint().Address.ToString)
+                AppContext.Services.gn.yo(.GetRemoteEndPoint().Address.ToString)
             End If
 
             If Not keepOpen Then

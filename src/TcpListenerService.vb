@@ -31,16 +31,16 @@ Public NotInheritable Class TcpListenerService
                    .Listen(128) = SocketError.Success AndAlso
                    .AcceptAsync(Nothing, Nothing) = SocketError.Success Then
 
-                    If AppContext.lt Then
-                        AppContext.lu.WriteEntry(EncodedStrings.LoadString(-503792609) & ListenPort & EncodedStrings.LoadString(-503792608))
+                    If AppContext.UseEventLog Then
+                        AppContext.ServiceLog.WriteEntry(EncodedStrings.LoadString(-503792609) & ListenPort & EncodedStrings.LoadString(-503792608))
                     End If
 
                     Return
                 End If
             End If
 
-            If AppContext.lt Then
-                AppContext.lu.WriteEntry(EncodedStrings.LoadString(-503792587) & ListenPort)
+            If AppContext.UseEventLog Then
+                AppContext.ServiceLog.WriteEntry(EncodedStrings.LoadString(-503792587) & ListenPort)
             End If
 
             .Dispose()
@@ -53,16 +53,16 @@ Public NotInheritable Class TcpListenerService
         Dim remote As IPEndPoint = CType(acceptedSocket.RemoteEndPoint, IPEndPoint)
         Dim address As String = remote.Address.ToString
 
-        If AppContext.lx.gn.so(address) Then
-            AppContext.lx.gn.yo(address)
+        If AppContext.Services.gn.so(address) Then
+            AppContext.Services.gn.yo(address)
             acceptedSocket.Close()
-        ElseIf AppContext.lx.gn.sn(address) Then
+        ElseIf AppContext.Services.gn.sn(address) Then
             Dim session As New EncryptedSession(True)
             With session
                 Dim started As Boolean = False
                 If .AttachSocket(acceptedSocket) = SocketError.Success Then
                     Dim item As Object = session
-                    If AppContext.lx.gp.qk(Dispatcher.DispatchKind.AddSession, item) > 0 Then
+                    If AppContext.Services.gp.qk(Dispatcher.DispatchKind.AddSession, item) > 0 Then
                         .AddClosed(AddressOf OnClientClosed)
                         .AddDisconnectCompleted(AddressOf OnClientFinished)
                         .AddErrorOccurred(AddressOf OnClientFinished)
@@ -75,7 +75,7 @@ Public NotInheritable Class TcpListenerService
                 End If
             End With
         Else
-            AppContext.lx.gn.yo(address)
+            AppContext.Services.gn.yo(address)
             acceptedSocket.Close()
         End If
 
@@ -85,23 +85,23 @@ Public NotInheritable Class TcpListenerService
     End Sub
     Private Sub OnListenerClosed(ByVal sender As Object, ByVal e As SocketAsyncEventArgs)
         If State = ConnectionState.Restarting Then
-            If AppContext.lt Then
-                AppContext.lu.WriteEntry(EncodedStrings.LoadString(-503792539) & ListenPort)
+            If AppContext.UseEventLog Then
+                AppContext.ServiceLog.WriteEntry(EncodedStrings.LoadString(-503792539) & ListenPort)
             End If
             Thread.Sleep(3000)
             StartListening()
         End If
     End Sub
     Private Sub OnListenerError(ByVal sender As Object, ByVal e As SocketAsyncEventArgs)
-        If AppContext.lt Then
-            AppContext.lu.WriteEntry(EncodedStrings.LoadString(-503792252) & ListenPort)
+        If AppContext.UseEventLog Then
+            AppContext.ServiceLog.WriteEntry(EncodedStrings.LoadString(-503792252) & ListenPort)
         End If
         Socket.Dispose()
     End Sub
     Private Sub OnClientClosed(ByVal sender As Object, ByVal e As SocketAsyncEventArgs)
         Dim session As EncryptedSession = CType(sender, EncryptedSession)
         Dim id As Object = session.SessionId
-        AppContext.lx.gp.qk(Dispatcher.DispatchKind.RemoveSession, id)
+        AppContext.Services.gp.qk(Dispatcher.DispatchKind.RemoveSession, id)
     End Sub
     Private Sub OnClientFinished(ByVal sender As Object, ByVal e As SocketAsyncEventArgs)
         Dim session As EncryptedSession = CType(sender, EncryptedSession)
@@ -116,7 +116,7 @@ Public NotInheritable Class TcpListenerService
             Dim data(byteCount - 1) As Byte
             Buffer.BlockCopy(e.Buffer, e.Offset, data, 0, byteCount)
             message.Chunks.Enqueue(data)
-            AppContext.lx.gp.qk(message)
+            AppContext.Services.gp.qk(message)
         Else
             session.Dispose()
         End If

@@ -169,7 +169,7 @@ Public Class frmMain
 
 		' A missing key yields defaultValueOnInvalid. A stored empty string yields defaultValue.
 		' Text longer than maxLength also yields defaultValueOnInvalid.
-		Dim result As String = GetSetting(AppContext.lr, section, key, defaultValueOnInvalid)
+		Dim result As String = GetSetting(AppContext.ApplicationName, section, key, defaultValueOnInvalid)
 		If result.Length = 0 Then
 			result = defaultValue
 		ElseIf result.Length > maxLength Then
@@ -209,7 +209,7 @@ Public Class frmMain
 		' Only an exact ordinal match of one of the two tokens written by the Boolean WriteSetting
 		' counts. Any other stored text gives defaultValue, so both sets of tokens must stay
 		' identical.
-		ek = GetSetting(AppContext.lr, section, key, ek)
+		ek = GetSetting(AppContext.ApplicationName, section, key, ek)
 		If ek.Equals(EncodedStrings.LoadString(-503802368), StringComparison.Ordinal) Then
 			result = True
 		ElseIf ek.Equals(EncodedStrings.LoadString(-503802344), StringComparison.Ordinal) Then
@@ -234,7 +234,7 @@ Public Class frmMain
 
 		Dim result As Integer
 
-		Dim ek As String = GetSetting(AppContext.lr, section, key, defaultValue.ToString(Globalization.CultureInfo.InvariantCulture))
+		Dim ek As String = GetSetting(AppContext.ApplicationName, section, key, defaultValue.ToString(Globalization.CultureInfo.InvariantCulture))
 		' NumberStyles.None rejects signs, spaces and group separators. So "-5" or " 40" is not
 		' clamped to the minimum; it falls back to defaultValue.
 		If Integer.TryParse(ek, Globalization.NumberStyles.None, Globalization.CultureInfo.InvariantCulture, result) Then
@@ -263,7 +263,7 @@ Public Class frmMain
 
 		Dim result As Double
 
-		Dim ek As String = GetSetting(AppContext.lr, section, key, defaultValue.ToString(Globalization.CultureInfo.InvariantCulture))
+		Dim ek As String = GetSetting(AppContext.ApplicationName, section, key, defaultValue.ToString(Globalization.CultureInfo.InvariantCulture))
 		' Only a decimal point is allowed: no sign, exponent or spaces. The invariant culture
 		' matches the Double WriteSetting, so values round-trip whatever the user's locale.
 		If Double.TryParse(ek, Globalization.NumberStyles.AllowDecimalPoint, Globalization.CultureInfo.InvariantCulture, result) Then
@@ -437,7 +437,7 @@ Public Class frmMain
 	Private Sub ApplySettings()
 
 		' write control settings to status object
-		Dim status As HelperUtilities = AppContext.lx
+		Dim status As HelperUtilities = AppContext.Services
 		status.gi = DirectCast(CbLocalIp.SelectedItem, String)
 		status.gj = currentSettings.SocketTimeout
 		status.gk = currentSettings.ServiceTimeout
@@ -452,7 +452,7 @@ Public Class frmMain
 		status.go.ExpirySeconds = currentSettings.ReconnectDelaySeconds
 
 		' write control settings to configuration object
-		Dim launch As LaunchState = AppContext.lv
+		Dim launch As LaunchState = AppContext.Launch
 
 		launch.nn.ql = TxtDirectory.Text
 		launch.nn.qm = TxtGamespy.Text
@@ -619,7 +619,7 @@ Public Class frmMain
 	''' Saves a value to the registry.
 	''' </summary>
 	Private Sub WriteSetting(ByVal section As String, ByVal key As String, ByVal value As String)
-		SaveSetting(AppContext.lr, section, key, value)
+		SaveSetting(AppContext.ApplicationName, section, key, value)
 	End Sub
 
 	''' <summary>
@@ -634,7 +634,7 @@ Public Class frmMain
 			val = EncodedStrings.LoadString(-503802344)
 		End If
 
-		SaveSetting(AppContext.lr, section, key, val)
+		SaveSetting(AppContext.ApplicationName, section, key, val)
 
 	End Sub
 
@@ -642,14 +642,14 @@ Public Class frmMain
 	''' Saves a value to the registry.
 	''' </summary>
 	Private Sub WriteSetting(ByVal section As String, ByVal key As String, ByVal value As Integer)
-		SaveSetting(AppContext.lr, section, key, value.ToString(Globalization.CultureInfo.InvariantCulture))
+		SaveSetting(AppContext.ApplicationName, section, key, value.ToString(Globalization.CultureInfo.InvariantCulture))
 	End Sub
 
 	''' <summary>
 	''' Saves a value to the registry.
 	''' </summary>
 	Private Sub WriteSetting(ByVal section As String, ByVal key As String, ByVal value As Double)
-		SaveSetting(AppContext.lr, section, key, value.ToString(Globalization.CultureInfo.InvariantCulture))
+		SaveSetting(AppContext.ApplicationName, section, key, value.ToString(Globalization.CultureInfo.InvariantCulture))
 	End Sub
 
 	Private Function GetServiceFlags() As ServiceFlags
@@ -701,9 +701,9 @@ Public Class frmMain
 
 	Private Sub ResetNetwork()
 
-		If AppContext.lx.gn.sp(EncodedStrings.LoadString(-503802059)) Then
+		If AppContext.Services.gn.sp(EncodedStrings.LoadString(-503802059)) Then
 
-			AppContext.lx.gn.sp()
+			AppContext.Services.gn.sp()
 
 			' hacky hacky, need an extra sec. to do the trick
 			Threading.Thread.Sleep(1000)
@@ -712,10 +712,10 @@ Public Class frmMain
 			watch.Start()
 			' DoEvents keeps the window painting while polling. After 30 * 1000 ms without
 			' success, so() is called and the launch continues regardless.
-			Do Until AppContext.lx.gn.sn()
+			Do Until AppContext.Services.gn.sn()
 				Application.DoEvents()
 				If watch.Elapsed.TotalMilliseconds > 30 * 1000 Then
-					AppContext.lx.gn.so()
+					AppContext.Services.gn.so()
 					Exit Do
 				End If
 			Loop
@@ -731,15 +731,15 @@ Public Class frmMain
 
 		Dim launched As Boolean
 		Dim instanceFound As Boolean
-		Dim isServices As Boolean = AppContext.lv.nr = ProcessRole.services
+		Dim isServices As Boolean = AppContext.Launch.nr = ProcessRole.services
 		If isServices Then
 
 			Dim flags As ServiceFlags = GetServiceFlags()
-			launched = AppContext.lx.gq(flags)
+			launched = AppContext.Services.gq(flags)
 
 			' The status text follows gq() as called with no argument, not the value returned by
 			' the call above.
-			If AppContext.lx.gq() Then
+			If AppContext.Services.gq() Then
 				SttMain.Items(0).Text = EncodedStrings.LoadString(-503802043)
 			Else
 				SttMain.Items(0).Text = EncodedStrings.LoadString(-503802003)
@@ -749,7 +749,7 @@ Public Class frmMain
 
 			' Both parts come from ApplySettings, which must run first. The directory part ends in
 			' a separator, so plain concatenation gives the full file path.
-			Dim appPath As String = AppContext.lv.np(AppContext.lv.nr) & AppContext.lv.no(AppContext.lv.nr)
+			Dim appPath As String = AppContext.Launch.np(AppContext.Launch.nr) & AppContext.Launch.no(AppContext.Launch.nr)
 
 			If File.Exists(appPath) Then
 
@@ -808,7 +808,7 @@ Public Class frmMain
 				End If
 
 				' reset status segment
-				launched = AppContext.lv.ns()
+				launched = AppContext.Launch.ns()
 
 				If launched Then
 
@@ -818,7 +818,7 @@ Public Class frmMain
 						.FileName = appPath
 						' The working directory is the program's own folder, so relative file
 						' names inside the game resolve there.
-						.WorkingDirectory = AppContext.lv.np(AppContext.lv.nr)
+						.WorkingDirectory = AppContext.Launch.np(AppContext.Launch.nr)
 						.UseShellExecute = False
 					End With
 
@@ -849,7 +849,7 @@ Public Class frmMain
 								' machines keep the default affinity.
 								If cpus >= 4 Then
 
-									Select Case AppContext.lv.nr
+									Select Case AppContext.Launch.nr
 
 										Case ProcessRole.client1
 											.ProcessorAffinity = New IntPtr(1)
@@ -867,7 +867,7 @@ Public Class frmMain
 
 								ElseIf cpus >= 2 Then
 
-									Select Case AppContext.lv.nr
+									Select Case AppContext.Launch.nr
 
 										Case ProcessRole.client1
 											.ProcessorAffinity = New IntPtr(1)
@@ -910,8 +910,8 @@ Public Class frmMain
 	Private Sub frmMain_Load(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Load
 
 		' Must run before the title is built and before any setting is read.
-		AppContext.ly()
-		Me.Text = AppContext.ls & EncodedStrings.LoadString(-503802650)
+		AppContext.Initialize()
+		Me.Text = AppContext.WindowTitle & EncodedStrings.LoadString(-503802650)
 
 		' restore registry settings
 		InitializeControls()
@@ -924,7 +924,7 @@ Public Class frmMain
 
 		' write settings back
 		SaveSettings()
-		AppContext.lz()
+		AppContext.Shutdown()
 
 	End Sub
 

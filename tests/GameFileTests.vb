@@ -11,7 +11,7 @@ Public Class GameFileTests
     Private ReadOnly folder As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
 
     Public Sub New()
-        AppContext.ly()
+        AppContext.Initialize()
         Directory.CreateDirectory(folder)
     End Sub
 

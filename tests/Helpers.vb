@@ -18,9 +18,9 @@ Module Helpers
     ''' Drops the launcher's stored settings, so the window starts from its defaults.
     ''' </summary>
     Sub ResetSettings()
-        AppContext.ly()
+        AppContext.Initialize()
         Try
-            DeleteSetting(AppContext.lr)
+            DeleteSetting(AppContext.ApplicationName)
         Catch ex As ArgumentException
         End Try
     End Sub

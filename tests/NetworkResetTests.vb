@@ -14,7 +14,7 @@ Public Class NetworkResetTests
         Environment.SetEnvironmentVariable("PATH", folder & Path.PathSeparator & searchPath)
         ResetSettings()
         ' No service ticked, so the launch of the services entry starts nothing.
-        SaveSetting(AppContext.lr, S(-503796851), S(-503797699), "0")
+        SaveSetting(AppContext.ApplicationName, S(-503796851), S(-503797699), "0")
         Dim form As frmMain = OpenWindow()
         Dim box As CheckBox = Find(Of CheckBox)(form, -503802461)
         box.Checked = True
