@@ -16,7 +16,7 @@ Public NotInheritable Class EncryptedSession
 #Region "Constructors"
     Sub New(ByVal initialize As Boolean)
         If initialize Then
-            Dim seed() As Byte = Encoding.UTF8.GetBytes(EncodedStrings.LoadString(-503796106)), salt() As Byte = HelperUtilities.gq(EncodedStrings.LoadString(-503799435))
+            Dim seed() As Byte = Encoding.UTF8.GetBytes(EncodedStrings.LoadString(-503796106)), salt() As Byte = HelperUtilities.ConvertHex(EncodedStrings.LoadString(-503799435))
             InitializeCipher(ReadCipher, seed, salt)
             InitializeCipher(WriteCipher, seed, salt)
             ReceiveBuffer = New Byte(2047) {}

@@ -10,27 +10,27 @@ Public NotInheritable Class HelperUtilities
 
 #Region "Variables"
     ''' <summary>Local address the services listen on.</summary>
-    Public gi As String
+    Public LocalAddress As String
     ''' <summary>Socket and service timeouts in milliseconds.</summary>
-    Public gj, gk As Integer
+    Public SocketTimeout, ServiceTimeout As Integer
     ''' <summary>Messages of the day.</summary>
-    Public gl() As String
+    Public MessagesOfTheDay() As String
     ''' <summary>Extra arguments.</summary>
-    Public gm() As String
-    Public gn As New AddressGuard()
-    Public go As New ClientSessionStore()
-    Public gp As New Dispatcher()
+    Public ExtraArguments() As String
+    Public Guard As New AddressGuard()
+    Public Store As New ClientSessionStore()
+    Public Chat As New Dispatcher()
 
     Private listeners() As ListenerBase = {New PathCommandHandler(), New ServiceQueryHandler(), New ServiceReplyHandler(), New TcpListenerService()}
     Private listenerFlags() As ServiceFlags = {ServiceFlags.Directory, ServiceFlags.Gamespy, ServiceFlags.Gamespy, ServiceFlags.Irc}
 #End Region
 #Region "Methods"
     ''' <summary>
-    ''' Stops the running services and starts those ticked in flags on gi; True when all of
-    ''' them listen.
+    ''' Stops the running services and starts those ticked in flags on LocalAddress; True when all
+    ''' of them listen.
     ''' </summary>
-    Public Function gq(ByVal flags As ServiceFlags) As Boolean
-        Dim address As IPAddress = IPAddress.Parse(gi)
+    Public Function Start(ByVal flags As ServiceFlags) As Boolean
+        Dim address As IPAddress = IPAddress.Parse(LocalAddress)
         Dim started As Boolean = True
         For index As Integer = 0 To UBound(listeners)
             listeners(index).Stop()
@@ -43,7 +43,7 @@ Public NotInheritable Class HelperUtilities
     ''' <summary>
     ''' Whether any service listens.
     ''' </summary>
-    Public Function gq() As Boolean
+    Public Function IsRunning() As Boolean
         For Each listener As ListenerBase In listeners
             If listener.IsListening() Then
                 Return True
@@ -55,16 +55,13 @@ Public NotInheritable Class HelperUtilities
     ''' Searches the keys of a request split on "\" (every other field from start) and returns
     ''' the index of the value after the first key equal to key, or -1.
     ''' </summary>
-    Public Shared Function gq(ByVal fields() As String, ByVal start As Integer, ByVal key As String) As Integer
+    Public Shared Function FindValue(ByVal fields() As String, ByVal start As Integer, ByVal key As String) As Integer
         For index As Integer = start To UBound(fields) - 1 Step 2
             If fields(index).Equals(key, StringComparison.Ordinal) Then
                 Return index + 1
             End If
         Next
         Return -1
-    End Function
-    Public Shared Function gq(ByVal hexText As String) As Byte()
-        Return ConvertHex(hexText)
     End Function
     Public Shared Function ConvertHex(ByVal hexText As String) As Byte()
         Dim bytes(hexText.Length \ 2 - 1) As Byte
@@ -82,9 +79,6 @@ Public NotInheritable Class HelperUtilities
             builder.Append(value.ToString("x2", CultureInfo.InvariantCulture))
         Next
         Return builder.ToString()
-    End Function
-    Public Shared Function gr(ByVal length As Integer) As String
-        Return RandomString(length)
     End Function
     ''' <summary>
     ''' Random letters, drawn from AppContext.Selector.
@@ -107,7 +101,7 @@ Public NotInheritable Class HelperUtilities
         For Each listener As ListenerBase In listeners
             listener.Stop()
         Next
-        go.Dispose()
+        Store.Dispose()
     End Sub
 #End Region
 End Class

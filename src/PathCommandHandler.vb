@@ -17,7 +17,7 @@ Public NotInheritable Class PathCommandHandler
 #End Region
 #Region "Methods"
     Protected Overrides Sub Initialize()
-        sessionVersion = AppContext.Services.go.GetVersion()
+        sessionVersion = AppContext.Services.Store.GetVersion()
     End Sub
     Protected Overrides Sub HandleConnection(ByVal connection As Object)
         Dim client As ClientContext = CType(connection, ClientContext)
@@ -28,7 +28,7 @@ Public NotInheritable Class PathCommandHandler
             Dim keepOpen As Boolean = False, reportAddress As Boolean = False
 
             If .nf = 0 Then
-                Dim s As String = EncodedStrings.LoadString(-503792259) & AppContext.Services.go.CreateToken(sessionVersion), data() As Byte = Encoding.UTF8.GetBytes(s)
+                Dim s As String = EncodedStrings.LoadString(-503792259) & AppContext.Services.Store.CreateToken(sessionVersion), data() As Byte = Encoding.UTF8.GetBytes(s)
                 keepOpen = .SendAsync(data, Nothing) = SocketError.Success
             ElseIf .nf < 512 Then
                 Dim s As String = Encoding.UTF8.GetString(.ne, 0, .nf)
@@ -38,7 +38,7 @@ Public NotInheritable Class PathCommandHandler
 
                     Dim canParse As Boolean = (fields.Length And 1) = 1
                     If Not canParse Then
-                        Dim emptyIndex As Integer = HelperUtilities.gq(fields, 1, String.Empty)
+                        Dim emptyIndex As Integer = HelperUtilities.FindValue(fields, 1, String.Empty)
                         If emptyIndex >= 0 Then
                             For index As Integer = emptyIndex To UBound(fields)
                                 fields(index - 1) = fields(index)
@@ -49,22 +49,22 @@ Public NotInheritable Class PathCommandHandler
                     End If
 
                     If canParse Then
-                        Dim accountIndex As Integer = HelperUtilities.gq(fields, 1, EncodedStrings.LoadString(-503793007))
+                        Dim accountIndex As Integer = HelperUtilities.FindValue(fields, 1, EncodedStrings.LoadString(-503793007))
                         If accountIndex = -1 Then
                             accountIndex = 0
                         End If
-                        Dim playerIndex As Integer = HelperUtilities.gq(fields, 1, EncodedStrings.LoadString(-503792977))
-                        If playerIndex >= 0 AndAlso AppContext.Services.go.IsValidToken(sessionVersion, fields(playerIndex)) Then
-                            Dim responseIndex As Integer = HelperUtilities.gq(fields, playerIndex + 1, EncodedStrings.LoadString(-503792964))
+                        Dim playerIndex As Integer = HelperUtilities.FindValue(fields, 1, EncodedStrings.LoadString(-503792977))
+                        If playerIndex >= 0 AndAlso AppContext.Services.Store.IsValidToken(sessionVersion, fields(playerIndex)) Then
+                            Dim responseIndex As Integer = HelperUtilities.FindValue(fields, playerIndex + 1, EncodedStrings.LoadString(-503792964))
                             If responseIndex >= 0 Then
-                                Dim serverIndex As Integer = HelperUtilities.gq(fields, 1, EncodedStrings.LoadString(-503792951))
+                                Dim serverIndex As Integer = HelperUtilities.FindValue(fields, 1, EncodedStrings.LoadString(-503792951))
                                 If serverIndex >= 0 Then
-                                    Dim characterIndex As Integer = HelperUtilities.gq(fields, serverIndex + 1, EncodedStrings.LoadString(-503792344))
+                                    Dim characterIndex As Integer = HelperUtilities.FindValue(fields, serverIndex + 1, EncodedStrings.LoadString(-503792344))
                                     If characterIndex >= 0 Then
-                                        Dim cardIndex As Integer = HelperUtilities.gq(fields, characterIndex + 1, EncodedStrings.LoadString(-503792346))
+                                        Dim cardIndex As Integer = HelperUtilities.FindValue(fields, characterIndex + 1, EncodedStrings.LoadString(-503792346))
                                         If cardIndex >= 0 Then
                                             Dim selection As Object = New String() {fields(serverIndex), fields(characterIndex), fields(cardIndex), fields(accountIndex)}
-                                            If AppContext.Services.go.Execute(ClientSessionStore.CommandKind.ListServers, selection) > 0 Then
+                                            If AppContext.Services.Store.Execute(ClientSessionStore.CommandKind.ListServers, selection) > 0 Then
                                                 reportAddress = False
                                                 Dim reply() As Byte = CType(selection, Byte())
                                                 .nf = 0
@@ -84,7 +84,7 @@ Public NotInheritable Class PathCommandHandler
             End If
 
             If reportAddress Then
-                AppContext.Services.gn.yo(.GetRemoteEndPoint().Address.ToString)
+                AppContext.Services.Guard.yo(.GetRemoteEndPoint().Address.ToString)
             End If
 
             If Not keepOpen Then

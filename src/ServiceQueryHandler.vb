@@ -27,7 +27,7 @@ Public NotInheritable Class ServiceQueryHandler
 #End Region
 #Region "Methods"
     Protected Overrides Sub Initialize()
-        sessionKeys = {HelperUtilities.gr(10), HelperUtilities.gr(24)}
+        sessionKeys = {HelperUtilities.RandomString(10), HelperUtilities.RandomString(24)}
         replies =
         {
             Encoding.UTF8.GetBytes(EncodedStrings.LoadString(-503792954) & sessionKeys(0) & EncodedStrings.LoadString(-503792913)),
@@ -56,15 +56,15 @@ Public NotInheritable Class ServiceQueryHandler
 
                     If (fields.Length And 1) = 1 Then
                         If s.StartsWith(EncodedStrings.LoadString(-503793503), StringComparison.Ordinal) Then
-                            Dim userIndex As Integer = HelperUtilities.gq(fields, 3, EncodedStrings.LoadString(-503793487))
+                            Dim userIndex As Integer = HelperUtilities.FindValue(fields, 3, EncodedStrings.LoadString(-503793487))
                             If userIndex >= 0 Then
-                                Dim passwordIndex As Integer = HelperUtilities.gq(fields, userIndex + 1, EncodedStrings.LoadString(-503793459))
+                                Dim passwordIndex As Integer = HelperUtilities.FindValue(fields, userIndex + 1, EncodedStrings.LoadString(-503793459))
                                 If passwordIndex >= 0 Then
-                                    Dim extraIndex As Integer = HelperUtilities.gq(fields, passwordIndex + 1, EncodedStrings.LoadString(-503793466))
+                                    Dim extraIndex As Integer = HelperUtilities.FindValue(fields, passwordIndex + 1, EncodedStrings.LoadString(-503793466))
                                     If extraIndex >= 0 Then
                                         reportAddress = False
                                         Dim credentials As Object = New String() {fields(userIndex), fields(passwordIndex), fields(extraIndex)}
-                                        Dim accountId As Long = AppContext.Services.go.Execute(ClientSessionStore.CommandKind.Register, credentials)
+                                        Dim accountId As Long = AppContext.Services.Store.Execute(ClientSessionStore.CommandKind.Register, credentials)
                                         If accountId > 0 Then
                                             Dim reply As String = EncodedStrings.LoadString(-503793449) & accountId & EncodedStrings.LoadString(-503793413) & accountId & EncodedStrings.LoadString(-503792913)
                                             Dim data() As Byte = Encoding.UTF8.GetBytes(reply)
@@ -84,15 +84,15 @@ Public NotInheritable Class ServiceQueryHandler
                                 End If
                             End If
                         ElseIf s.StartsWith(EncodedStrings.LoadString(-503793651), StringComparison.Ordinal) Then
-                            Dim nameIndex As Integer = HelperUtilities.gq(fields, 3, EncodedStrings.LoadString(-503793637))
+                            Dim nameIndex As Integer = HelperUtilities.FindValue(fields, 3, EncodedStrings.LoadString(-503793637))
                             If nameIndex >= 0 Then
-                                Dim mailIndex As Integer = HelperUtilities.gq(fields, nameIndex + 1, EncodedStrings.LoadString(-503793621))
+                                Dim mailIndex As Integer = HelperUtilities.FindValue(fields, nameIndex + 1, EncodedStrings.LoadString(-503793621))
                                 If mailIndex >= 0 Then
-                                    Dim passwordIndex As Integer = HelperUtilities.gq(fields, mailIndex + 1, EncodedStrings.LoadString(-503793628))
+                                    Dim passwordIndex As Integer = HelperUtilities.FindValue(fields, mailIndex + 1, EncodedStrings.LoadString(-503793628))
                                     If passwordIndex = -1 Then
                                         passwordIndex = 0
                                     End If
-                                    Dim secretIndex As Integer = HelperUtilities.gq(fields, mailIndex + 1, EncodedStrings.LoadString(-503793613))
+                                    Dim secretIndex As Integer = HelperUtilities.FindValue(fields, mailIndex + 1, EncodedStrings.LoadString(-503793613))
                                     If secretIndex >= 0 Then
                                         Dim atIndex As Integer = fields(mailIndex).IndexOf("@"c)
                                         If atIndex >= 0 Then
@@ -100,7 +100,7 @@ Public NotInheritable Class ServiceQueryHandler
                                             Dim domain As String = fields(mailIndex).Substring(atIndex + 1)
                                             Dim mailbox As String = fields(mailIndex).Substring(0, atIndex)
                                             Dim account As Object = New String() {fields(passwordIndex), domain, mailbox, sessionKeys(0), fields(secretIndex), fields(nameIndex)}
-                                            Dim accountId As Long = AppContext.Services.go.Execute(ClientSessionStore.CommandKind.Login, account)
+                                            Dim accountId As Long = AppContext.Services.Store.Execute(ClientSessionStore.CommandKind.Login, account)
                                             If accountId > 0 Then
                                                 Dim builder As New StringBuilder(512)
                                                 builder.Append(EncodedStrings.LoadString(-503793600))
@@ -139,7 +139,7 @@ Public NotInheritable Class ServiceQueryHandler
                                 End If
                             End If
                         ElseIf s.StartsWith(EncodedStrings.LoadString(-503793264), StringComparison.Ordinal) Then
-                            Dim commandIndex As Integer = HelperUtilities.gq(fields, 3, EncodedStrings.LoadString(-503793247))
+                            Dim commandIndex As Integer = HelperUtilities.FindValue(fields, 3, EncodedStrings.LoadString(-503793247))
                             If commandIndex >= 0 Then
                                 reportAddress = False
                             End If
@@ -153,7 +153,7 @@ Public NotInheritable Class ServiceQueryHandler
             End If
 
             If reportAddress Then
-                AppContext.Services.gn.yo(.GetRemoteEndPoint().Address.ToString)
+                AppContext.Services.Guard.yo(.GetRemoteEndPoint().Address.ToString)
             End If
 
             If Not keepOpen Then

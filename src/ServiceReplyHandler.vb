@@ -41,7 +41,7 @@ Public NotInheritable Class ServiceReplyHandler
                    s.EndsWith(EncodedStrings.LoadString(-503793021), StringComparison.Ordinal) Then
                     Dim cardName As Object = s.Substring(14, s.Length - 21)
                     Dim kind As ReplyKind
-                    If AppContext.Services.go.Execute(ClientSessionStore.CommandKind.LookupEmail, cardName) > 0 Then
+                    If AppContext.Services.Store.Execute(ClientSessionStore.CommandKind.LookupEmail, cardName) > 0 Then
                         kind = ReplyKind.Login
                     Else
                         kind = ReplyKind.Welcome1
@@ -49,7 +49,7 @@ Public NotInheritable Class ServiceReplyHandler
                     .nf = 0
                     keepOpen = .SendAsync(replies(kind), Nothing) = SocketError.Success
                 Else
-                    AppContext.Services.gn.yo(.GetRemoteEndPoint().Address.ToString)
+                    AppContext.Services.Guard.yo(.GetRemoteEndPoint().Address.ToString)
                 End If
             End If
 

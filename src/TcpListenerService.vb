@@ -53,16 +53,16 @@ Public NotInheritable Class TcpListenerService
         Dim remote As IPEndPoint = CType(acceptedSocket.RemoteEndPoint, IPEndPoint)
         Dim address As String = remote.Address.ToString
 
-        If AppContext.Services.gn.so(address) Then
-            AppContext.Services.gn.yo(address)
+        If AppContext.Services.Guard.so(address) Then
+            AppContext.Services.Guard.yo(address)
             acceptedSocket.Close()
-        ElseIf AppContext.Services.gn.sn(address) Then
+        ElseIf AppContext.Services.Guard.sn(address) Then
             Dim session As New EncryptedSession(True)
             With session
                 Dim started As Boolean = False
                 If .AttachSocket(acceptedSocket) = SocketError.Success Then
                     Dim item As Object = session
-                    If AppContext.Services.gp.qk(Dispatcher.DispatchKind.AddSession, item) > 0 Then
+                    If AppContext.Services.Chat.qk(Dispatcher.DispatchKind.AddSession, item) > 0 Then
                         .AddClosed(AddressOf OnClientClosed)
                         .AddDisconnectCompleted(AddressOf OnClientFinished)
                         .AddErrorOccurred(AddressOf OnClientFinished)
@@ -75,7 +75,7 @@ Public NotInheritable Class TcpListenerService
                 End If
             End With
         Else
-            AppContext.Services.gn.yo(address)
+            AppContext.Services.Guard.yo(address)
             acceptedSocket.Close()
         End If
 
@@ -101,7 +101,7 @@ Public NotInheritable Class TcpListenerService
     Private Sub OnClientClosed(ByVal sender As Object, ByVal e As SocketAsyncEventArgs)
         Dim session As EncryptedSession = CType(sender, EncryptedSession)
         Dim id As Object = session.SessionId
-        AppContext.Services.gp.qk(Dispatcher.DispatchKind.RemoveSession, id)
+        AppContext.Services.Chat.qk(Dispatcher.DispatchKind.RemoveSession, id)
     End Sub
     Private Sub OnClientFinished(ByVal sender As Object, ByVal e As SocketAsyncEventArgs)
         Dim session As EncryptedSession = CType(sender, EncryptedSession)
@@ -116,7 +116,7 @@ Public NotInheritable Class TcpListenerService
             Dim data(byteCount - 1) As Byte
             Buffer.BlockCopy(e.Buffer, e.Offset, data, 0, byteCount)
             message.Chunks.Enqueue(data)
-            AppContext.Services.gp.qk(message)
+            AppContext.Services.Chat.qk(message)
         Else
             session.Dispose()
         End If

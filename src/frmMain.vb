@@ -436,20 +436,20 @@ Public Class frmMain
 
 	Private Sub ApplySettings()
 
-		' write control settings to status object
-		Dim status As HelperUtilities = AppContext.Services
-		status.gi = DirectCast(CbLocalIp.SelectedItem, String)
-		status.gj = currentSettings.SocketTimeout
-		status.gk = currentSettings.ServiceTimeout
+		' write control settings to the services
+		Dim services As HelperUtilities = AppContext.Services
+		services.LocalAddress = DirectCast(CbLocalIp.SelectedItem, String)
+		services.SocketTimeout = currentSettings.SocketTimeout
+		services.ServiceTimeout = currentSettings.ServiceTimeout
 		' Entry 0 differs from the four message texts; the other entries follow the same order as
 		' the registry reads.
-		status.gl = New String() {EncodedStrings.LoadString(-503802292), TxtMotdSys.Text, TxtMotdEaw.Text, TxtMotdOp.Text, TxtMotd3.Text}
+		services.MessagesOfTheDay = New String() {EncodedStrings.LoadString(-503802292), TxtMotdSys.Text, TxtMotdEaw.Text, TxtMotdOp.Text, TxtMotd3.Text}
 		' Uses the same delimiter as the resolution list. Empty pieces are dropped, so doubled or
 		' trailing delimiters add no empty arguments.
-		status.gm = currentSettings.ExtraArguments.Split(New String() {EncodedStrings.LoadString(-503799310)}, StringSplitOptions.RemoveEmptyEntries)
-		status.gn.sl = currentSettings.MaxPlayers
-		status.gn.sm = currentSettings.HeartbeatInterval
-		status.go.ExpirySeconds = currentSettings.ReconnectDelaySeconds
+		services.ExtraArguments = currentSettings.ExtraArguments.Split(New String() {EncodedStrings.LoadString(-503799310)}, StringSplitOptions.RemoveEmptyEntries)
+		services.Guard.sl = currentSettings.MaxPlayers
+		services.Guard.sm = currentSettings.HeartbeatInterval
+		services.Store.ExpirySeconds = currentSettings.ReconnectDelaySeconds
 
 		' write control settings to configuration object
 		Dim launch As LaunchState = AppContext.Launch
@@ -701,9 +701,9 @@ Public Class frmMain
 
 	Private Sub ResetNetwork()
 
-		If AppContext.Services.gn.sp(EncodedStrings.LoadString(-503802059)) Then
+		If AppContext.Services.Guard.sp(EncodedStrings.LoadString(-503802059)) Then
 
-			AppContext.Services.gn.sp()
+			AppContext.Services.Guard.sp()
 
 			' hacky hacky, need an extra sec. to do the trick
 			Threading.Thread.Sleep(1000)
@@ -712,10 +712,10 @@ Public Class frmMain
 			watch.Start()
 			' DoEvents keeps the window painting while polling. After 30 * 1000 ms without
 			' success, so() is called and the launch continues regardless.
-			Do Until AppContext.Services.gn.sn()
+			Do Until AppContext.Services.Guard.sn()
 				Application.DoEvents()
 				If watch.Elapsed.TotalMilliseconds > 30 * 1000 Then
-					AppContext.Services.gn.so()
+					AppContext.Services.Guard.so()
 					Exit Do
 				End If
 			Loop
@@ -735,11 +735,10 @@ Public Class frmMain
 		If isServices Then
 
 			Dim flags As ServiceFlags = GetServiceFlags()
-			launched = AppContext.Services.gq(flags)
+			launched = AppContext.Services.Start(flags)
 
-			' The status text follows gq() as called with no argument, not the value returned by
-			' the call above.
-			If AppContext.Services.gq() Then
+			' The status text follows IsRunning(), not the value returned by the call above.
+			If AppContext.Services.IsRunning() Then
 				SttMain.Items(0).Text = EncodedStrings.LoadString(-503802043)
 			Else
 				SttMain.Items(0).Text = EncodedStrings.LoadString(-503802003)

@@ -15,7 +15,7 @@ Public Class ServiceTests
         Dim form As frmMain = StartServices()
         For Each address As String In {"192.0.2.1", "192.0.2.2"}
             Dim server As Object = New String() {address, "2000", "game", "host", "path", "owner", "tag"}
-            AppContext.Services.go.Execute(ClientSessionStore.CommandKind.UpdateServer, server)
+            AppContext.Services.Store.Execute(ClientSessionStore.CommandKind.UpdateServer, server)
         Next
 
         Using client As New Client(28900)
@@ -74,7 +74,7 @@ Public Class ServiceTests
     <Fact>
     Public Sub RegistryKeepsServersUntilTheWindowsExpiry()
         Dim form As frmMain = StartServices()
-        Dim store As ClientSessionStore = AppContext.Services.go
+        Dim store As ClientSessionStore = AppContext.Services.Store
         Dim server As Object = New String() {"192.0.2.1", "2000", "game", "host", "path", "owner", "tag"}
         Dim id As Long = store.Execute(ClientSessionStore.CommandKind.UpdateServer, server)
         Assert.Equal(id, store.Execute(ClientSessionStore.CommandKind.UpdateServer, server))
@@ -122,7 +122,7 @@ Public Class ServiceTests
     <Fact>
     Public Sub GuardRefusesBadSendersAndAddressesOverTheLimit()
         Dim form As frmMain = StartServices()
-        AppContext.Services.gn.sl = 1
+        AppContext.Services.Guard.sl = 1
 
         Using first As New Client(29900)
             Assert.StartsWith(S(-503792954), first.Receive())

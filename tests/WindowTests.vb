@@ -50,9 +50,9 @@ Public Class WindowTests
         SaveSetting(AppContext.ApplicationName, S(-503796798), S(-503796770), String.Empty)
         Dim form As frmMain = OpenWindow()
 
-        Assert.Equal(1000, AppContext.Services.gj)
+        Assert.Equal(1000, AppContext.Services.SocketTimeout)
         Assert.Equal(50, Find(Of TrackBar)(form, -503803167).Value)
-        Assert.Equal(New String() {S(-503797547)}, AppContext.Services.gm)
+        Assert.Equal(New String() {S(-503797547)}, AppContext.Services.ExtraArguments)
         Assert.False(Find(Of CheckBox)(form, -503803115).Checked)
         Assert.Equal(S(-503792027), Find(Of TextBox)(form, -503800509).Text)
         form.Close()
