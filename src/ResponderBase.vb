@@ -27,7 +27,7 @@ Public MustInherit Class ResponderBase
         Dim acceptedSocket As System.Net.Sockets.Socket = e.AcceptSocket
         Dim address As String = CType(acceptedSocket.RemoteEndPoint, IPEndPoint).Address.ToString
 
-        If Not AppContext.Services.Guard.so(address) AndAlso AppContext.Services.Guard.sn(address) Then
+        If Not AppContext.Services.Guard.IsRefused(address) AndAlso AppContext.Services.Guard.Admit(address) Then
             Dim client As New ClientContext
             If client.AttachSocket(acceptedSocket) = SocketError.Success Then
                 client.AddReceiveCompleted(AddressOf OnReceiveCompleted)
@@ -36,7 +36,7 @@ Public MustInherit Class ResponderBase
                 HandleConnection(client)
             End If
         Else
-            AppContext.Services.Guard.yo(address)
+            AppContext.Services.Guard.Refuse(address)
             acceptedSocket.Close()
         End If
 

@@ -153,7 +153,7 @@ Public NotInheritable Class ServiceQueryHandler
             End If
 
             If reportAddress Then
-                AppContext.Services.Guard.yo(.GetRemoteEndPoint().Address.ToString)
+                AppContext.Services.Guard.Refuse(.GetRemoteEndPoint().Address.ToString)
             End If
 
             If Not keepOpen Then

@@ -49,7 +49,7 @@ Public NotInheritable Class ServiceReplyHandler
                     .nf = 0
                     keepOpen = .SendAsync(replies(kind), Nothing) = SocketError.Success
                 Else
-                    AppContext.Services.Guard.yo(.GetRemoteEndPoint().Address.ToString)
+                    AppContext.Services.Guard.Refuse(.GetRemoteEndPoint().Address.ToString)
                 End If
             End If
 

@@ -53,10 +53,10 @@ Public NotInheritable Class TcpListenerService
         Dim remote As IPEndPoint = CType(acceptedSocket.RemoteEndPoint, IPEndPoint)
         Dim address As String = remote.Address.ToString
 
-        If AppContext.Services.Guard.so(address) Then
-            AppContext.Services.Guard.yo(address)
+        If AppContext.Services.Guard.IsRefused(address) Then
+            AppContext.Services.Guard.Refuse(address)
             acceptedSocket.Close()
-        ElseIf AppContext.Services.Guard.sn(address) Then
+        ElseIf AppContext.Services.Guard.Admit(address) Then
             Dim session As New EncryptedSession(True)
             With session
                 Dim started As Boolean = False
@@ -75,7 +75,7 @@ Public NotInheritable Class TcpListenerService
                 End If
             End With
         Else
-            AppContext.Services.Guard.yo(address)
+            AppContext.Services.Guard.Refuse(address)
             acceptedSocket.Close()
         End If
 

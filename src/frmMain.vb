@@ -447,8 +447,8 @@ Public Class frmMain
 		' Uses the same delimiter as the resolution list. Empty pieces are dropped, so doubled or
 		' trailing delimiters add no empty arguments.
 		services.ExtraArguments = currentSettings.ExtraArguments.Split(New String() {EncodedStrings.LoadString(-503799310)}, StringSplitOptions.RemoveEmptyEntries)
-		services.Guard.sl = currentSettings.MaxPlayers
-		services.Guard.sm = currentSettings.HeartbeatInterval
+		services.Guard.PlayerLimit = currentSettings.MaxPlayers
+		services.Guard.HoldMilliseconds = currentSettings.HeartbeatInterval
 		services.Store.ExpirySeconds = currentSettings.ReconnectDelaySeconds
 
 		' write control settings to configuration object
@@ -701,9 +701,9 @@ Public Class frmMain
 
 	Private Sub ResetNetwork()
 
-		If AppContext.Services.Guard.sp(EncodedStrings.LoadString(-503802059)) Then
+		If AppContext.Services.Guard.FindTool(EncodedStrings.LoadString(-503802059)) Then
 
-			AppContext.Services.Guard.sp()
+			AppContext.Services.Guard.StartTool()
 
 			' hacky hacky, need an extra sec. to do the trick
 			Threading.Thread.Sleep(1000)
@@ -711,11 +711,11 @@ Public Class frmMain
 			Dim watch As New Stopwatch()
 			watch.Start()
 			' DoEvents keeps the window painting while polling. After 30 * 1000 ms without
-			' success, so() is called and the launch continues regardless.
-			Do Until AppContext.Services.Guard.sn()
+			' success, EndTool() is called and the launch continues regardless.
+			Do Until AppContext.Services.Guard.ToolExited()
 				Application.DoEvents()
 				If watch.Elapsed.TotalMilliseconds > 30 * 1000 Then
-					AppContext.Services.Guard.so()
+					AppContext.Services.Guard.EndTool()
 					Exit Do
 				End If
 			Loop

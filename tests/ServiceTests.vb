@@ -122,7 +122,7 @@ Public Class ServiceTests
     <Fact>
     Public Sub GuardRefusesBadSendersAndAddressesOverTheLimit()
         Dim form As frmMain = StartServices()
-        AppContext.Services.Guard.sl = 1
+        AppContext.Services.Guard.PlayerLimit = 1
 
         Using first As New Client(29900)
             Assert.StartsWith(S(-503792954), first.Receive())
@@ -142,15 +142,15 @@ Public Class ServiceTests
 
     <Fact>
     Public Sub GuardForgetsAddressesAfterItsInterval()
-        Dim guard As New AddressGuard() With {.sl = 1, .sm = 200}
-        Assert.True(guard.sn("a"))
-        Assert.True(guard.sn("a"))
-        Assert.False(guard.sn("b"))
-        guard.yo("c")
-        Assert.True(guard.so("c"))
+        Dim guard As New AddressGuard() With {.PlayerLimit = 1, .HoldMilliseconds = 200}
+        Assert.True(guard.Admit("a"))
+        Assert.True(guard.Admit("a"))
+        Assert.False(guard.Admit("b"))
+        guard.Refuse("c")
+        Assert.True(guard.IsRefused("c"))
         Threading.Thread.Sleep(300)
-        Assert.True(guard.sn("b"))
-        Assert.False(guard.so("c"))
+        Assert.True(guard.Admit("b"))
+        Assert.False(guard.IsRefused("c"))
     End Sub
 
     Private Shared Function ListRequest(ByVal format As String) As String
