@@ -16,43 +16,43 @@ Public NotInheritable Class LaunchState
 #Region "Structures"
     ''' <summary>Hosts of the directory, Gamespy, HTTP and IRC services.</summary>
     Public Structure Hosts
-        Public ql, qm, qn, qo As String
+        Public Directory, Gamespy, Http, Irc As String
     End Structure
-    ''' <summary>Resolution, then software, windowed, backdrop, fps and spacedust (1 or 0), then the master, music and voice volumes.</summary>
+    ''' <summary>Software, Windowed, Backdrop, Fps and Spacedust hold 1 or 0.</summary>
     Public Structure Options
-        Public qp As Size
-        Public qq, qr, qs, qt, qu, qv, qw, qx As Integer
+        Public Resolution As Size
+        Public Software, Windowed, Backdrop, Fps, Spacedust, MasterVolume, MusicVolume, VoiceVolume As Integer
     End Structure
 #End Region
 #Region "Variables"
-    Public nn As Hosts
+    Public ServiceHosts As Hosts
     ''' <summary>File names and folders of the programs, indexed by role.</summary>
-    Public no(), np() As String
-    Public nq As Options
-    Public nr As ProcessRole
+    Public FileNames(), Folders() As String
+    Public GameOptions As Options
+    Public Role As ProcessRole
 #End Region
 #Region "Methods"
     ''' <summary>
     ''' Writes the options into the chosen program's settings file and, for a client, fits its
     ''' layout file to the resolution. True when the program may start.
     ''' </summary>
-    Public Function ns() As Boolean
-        Dim folder As String = np(nr)
+    Public Function WriteGameFiles() As Boolean
+        Dim folder As String = Folders(Role)
         Dim settings As New IniFile()
         Dim result As Boolean = settings.Load(folder & SettingsFile)
         If result Then
-            Dim values() As Integer = {nq.qp.Width, nq.qp.Height, nq.qq, nq.qr, nq.qs, nq.qt, nq.qu, nq.qv, nq.qw, nq.qx}
+            Dim values() As Integer = {GameOptions.Resolution.Width, GameOptions.Resolution.Height, GameOptions.Software, GameOptions.Windowed, GameOptions.Backdrop, GameOptions.Fps, GameOptions.Spacedust, GameOptions.MasterVolume, GameOptions.MusicVolume, GameOptions.VoiceVolume}
             For index As Integer = 0 To UBound(values)
                 settings.SetValue(OptionsSection, OptionKeys(index), values(index))
             Next
-            Dim hostNames() As String = {nn.ql, nn.qm, nn.qn, nn.qo}
+            Dim hostNames() As String = {ServiceHosts.Directory, ServiceHosts.Gamespy, ServiceHosts.Http, ServiceHosts.Irc}
             For index As Integer = 0 To UBound(hostNames)
                 settings.SetValue(HostsSection, HostKeys(index), hostNames(index), True)
             Next
             result = settings.Save()
         End If
-        If result AndAlso nr < ProcessRole.services Then
-            result = New LayoutLoader().ChooseVariant(CType(nr, LayoutLoader.DisplayMode), folder & LayoutFile, nq.qp)
+        If result AndAlso Role < ProcessRole.services Then
+            result = New LayoutLoader().ChooseVariant(CType(Role, LayoutLoader.DisplayMode), folder & LayoutFile, GameOptions.Resolution)
         End If
         Return result
     End Function

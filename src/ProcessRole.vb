@@ -1,5 +1,5 @@
 ''' <summary>
-''' The program chosen in the window. Values index LaunchState.no / np; a server shares the
+''' The program chosen in the window. Values index LaunchState.FileNames / Folders; a server shares the
 ''' custom name of the client five below it.
 ''' </summary>
 Public Enum ProcessRole

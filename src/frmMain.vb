@@ -454,15 +454,15 @@ Public Class frmMain
 		' write control settings to configuration object
 		Dim launch As LaunchState = AppContext.Launch
 
-		launch.nn.ql = TxtDirectory.Text
-		launch.nn.qm = TxtGamespy.Text
-		launch.nn.qn = TxtHttp.Text
-		launch.nn.qo = TxtIrc.Text
-		' Both arrays are indexed by role value and read as np(nr) & no(nr) in LaunchApplication.
+		launch.ServiceHosts.Directory = TxtDirectory.Text
+		launch.ServiceHosts.Gamespy = TxtGamespy.Text
+		launch.ServiceHosts.Http = TxtHttp.Text
+		launch.ServiceHosts.Irc = TxtIrc.Text
+		' Both arrays are indexed by role value and read as Folders(Role) & FileNames(Role) in LaunchApplication.
 		' A cleared path gives empty strings here, so the joined path fails File.Exists and only a
 		' beep results.
-		launch.no = New String() {Nothing, GetFileName(LblPathClient1.Text), GetFileName(LblPathClientEaw.Text), GetFileName(LblPathClientOp.Text), GetFileName(LblPathClient3.Text), Nothing, String.Empty, GetFileName(LblPathServerEaw.Text), GetFileName(LblPathServerOp.Text), GetFileName(LblPathServer3.Text)}
-		launch.np = New String() {Nothing, GetDirectory(LblPathClient1.Text), GetDirectory(LblPathClientEaw.Text), GetDirectory(LblPathClientOp.Text), GetDirectory(LblPathClient3.Text), Nothing, String.Empty, GetDirectory(LblPathServerEaw.Text), GetDirectory(LblPathServerOp.Text), GetDirectory(LblPathServer3.Text)}
+		launch.FileNames = New String() {Nothing, GetFileName(LblPathClient1.Text), GetFileName(LblPathClientEaw.Text), GetFileName(LblPathClientOp.Text), GetFileName(LblPathClient3.Text), Nothing, String.Empty, GetFileName(LblPathServerEaw.Text), GetFileName(LblPathServerOp.Text), GetFileName(LblPathServer3.Text)}
+		launch.Folders = New String() {Nothing, GetDirectory(LblPathClient1.Text), GetDirectory(LblPathClientEaw.Text), GetDirectory(LblPathClientOp.Text), GetDirectory(LblPathClient3.Text), Nothing, String.Empty, GetDirectory(LblPathServerEaw.Text), GetDirectory(LblPathServerOp.Text), GetDirectory(LblPathServer3.Text)}
 
 		Dim resolution As String = CbResolution.Text
 		Dim dims() As String
@@ -473,8 +473,8 @@ Public Class frmMain
 		Do
 			dims = resolution.Split(New String() {EncodedStrings.LoadString(-503796728)}, StringSplitOptions.RemoveEmptyEntries)
 			parsed = ((dims.Length = 2) AndAlso
-				Integer.TryParse(dims(0), Globalization.NumberStyles.None, Globalization.CultureInfo.InvariantCulture, launch.nq.qp.Width) AndAlso
-				Integer.TryParse(dims(1), Globalization.NumberStyles.None, Globalization.CultureInfo.InvariantCulture, launch.nq.qp.Height))
+				Integer.TryParse(dims(0), Globalization.NumberStyles.None, Globalization.CultureInfo.InvariantCulture, launch.GameOptions.Resolution.Width) AndAlso
+				Integer.TryParse(dims(1), Globalization.NumberStyles.None, Globalization.CultureInfo.InvariantCulture, launch.GameOptions.Resolution.Height))
 			If parsed Then
 				Exit Do
 			End If
@@ -482,38 +482,38 @@ Public Class frmMain
 		Loop
 
 		If ChkSoftware.Checked Then
-			launch.nq.qq = 1
+			launch.GameOptions.Software = 1
 		Else
-			launch.nq.qq = 0
+			launch.GameOptions.Software = 0
 		End If
 		If ChkWindowed.Checked Then
-			launch.nq.qr = 1
+			launch.GameOptions.Windowed = 1
 		Else
-			launch.nq.qr = 0
+			launch.GameOptions.Windowed = 0
 		End If
 		If ChkBackdrop.Checked Then
-			launch.nq.qs = 1
+			launch.GameOptions.Backdrop = 1
 		Else
-			launch.nq.qs = 0
+			launch.GameOptions.Backdrop = 0
 		End If
 		If ChkFps.Checked Then
-			launch.nq.qt = 1
+			launch.GameOptions.Fps = 1
 		Else
-			launch.nq.qt = 0
+			launch.GameOptions.Fps = 0
 		End If
 		If ChkSpacedust.Checked Then
-			launch.nq.qu = 1
+			launch.GameOptions.Spacedust = 1
 		Else
-			launch.nq.qu = 0
+			launch.GameOptions.Spacedust = 0
 		End If
 
-		launch.nq.qv = TrbMaster.Value
-		launch.nq.qw = TrbMusic.Value
-		launch.nq.qx = TrbVoice.Value
+		launch.GameOptions.MasterVolume = TrbMaster.Value
+		launch.GameOptions.MusicVolume = TrbMusic.Value
+		launch.GameOptions.VoiceVolume = TrbVoice.Value
 
 		' GetSelectedRole needs a valid SelectedIndex. That holds after SelectApplication, which
 		' always picks an index within the list.
-		launch.nr = GetSelectedRole()
+		launch.Role = GetSelectedRole()
 
 	End Sub
 
@@ -731,7 +731,7 @@ Public Class frmMain
 
 		Dim launched As Boolean
 		Dim instanceFound As Boolean
-		Dim isServices As Boolean = AppContext.Launch.nr = ProcessRole.services
+		Dim isServices As Boolean = AppContext.Launch.Role = ProcessRole.services
 		If isServices Then
 
 			Dim flags As ServiceFlags = GetServiceFlags()
@@ -748,7 +748,7 @@ Public Class frmMain
 
 			' Both parts come from ApplySettings, which must run first. The directory part ends in
 			' a separator, so plain concatenation gives the full file path.
-			Dim appPath As String = AppContext.Launch.np(AppContext.Launch.nr) & AppContext.Launch.no(AppContext.Launch.nr)
+			Dim appPath As String = AppContext.Launch.Folders(AppContext.Launch.Role) & AppContext.Launch.FileNames(AppContext.Launch.Role)
 
 			If File.Exists(appPath) Then
 
@@ -807,7 +807,7 @@ Public Class frmMain
 				End If
 
 				' reset status segment
-				launched = AppContext.Launch.ns()
+				launched = AppContext.Launch.WriteGameFiles()
 
 				If launched Then
 
@@ -817,7 +817,7 @@ Public Class frmMain
 						.FileName = appPath
 						' The working directory is the program's own folder, so relative file
 						' names inside the game resolve there.
-						.WorkingDirectory = AppContext.Launch.np(AppContext.Launch.nr)
+						.WorkingDirectory = AppContext.Launch.Folders(AppContext.Launch.Role)
 						.UseShellExecute = False
 					End With
 
@@ -848,7 +848,7 @@ Public Class frmMain
 								' machines keep the default affinity.
 								If cpus >= 4 Then
 
-									Select Case AppContext.Launch.nr
+									Select Case AppContext.Launch.Role
 
 										Case ProcessRole.client1
 											.ProcessorAffinity = New IntPtr(1)
@@ -866,7 +866,7 @@ Public Class frmMain
 
 								ElseIf cpus >= 2 Then
 
-									Select Case AppContext.Launch.nr
+									Select Case AppContext.Launch.Role
 
 										Case ProcessRole.client1
 											.ProcessorAffinity = New IntPtr(1)
