@@ -23,15 +23,15 @@ Public NotInheritable Class PathCommandHandler
         Dim client As ClientContext = CType(connection, ClientContext)
 
         With client
-            .ng.Wait()
+            .Gate.Wait()
 
             Dim keepOpen As Boolean = False, reportAddress As Boolean = False
 
-            If .nf = 0 Then
+            If .RequestLength = 0 Then
                 Dim s As String = EncodedStrings.LoadString(-503792259) & AppContext.Services.Store.CreateToken(sessionVersion), data() As Byte = Encoding.UTF8.GetBytes(s)
                 keepOpen = .SendAsync(data, Nothing) = SocketError.Success
-            ElseIf .nf < 512 Then
-                Dim s As String = Encoding.UTF8.GetString(.ne, 0, .nf)
+            ElseIf .RequestLength < 512 Then
+                Dim s As String = Encoding.UTF8.GetString(.Request, 0, .RequestLength)
                 If s.EndsWith(EncodedStrings.LoadString(-503793021), StringComparison.Ordinal) Then
                     Dim fields() As String = s.Split({"\"c}, StringSplitOptions.None)
                     reportAddress = True
@@ -67,7 +67,7 @@ Public NotInheritable Class PathCommandHandler
                                             If AppContext.Services.Store.Execute(ClientSessionStore.CommandKind.ListServers, selection) > 0 Then
                                                 reportAddress = False
                                                 Dim reply() As Byte = CType(selection, Byte())
-                                                .nf = 0
+                                                .RequestLength = 0
                                                 keepOpen = .SendAsync(reply, Nothing) = SocketError.Success
                                             End If
                                         End If
@@ -92,7 +92,7 @@ Public NotInheritable Class PathCommandHandler
             End If
 
             If Not .IsNotOpen() Then
-                .ng.Release()
+                .Gate.Release()
             End If
         End With
     End Sub

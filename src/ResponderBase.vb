@@ -48,15 +48,15 @@ Public MustInherit Class ResponderBase
         Socket.Dispose()
     End Sub
     ''' <summary>
-    ''' Gathers the received bytes in ne (512 at most) and hands the connection on; no bytes means
-    ''' the client closed it.
+    ''' Gathers the received bytes in Request (512 at most) and hands the connection on; no bytes
+    ''' means the client closed it.
     ''' </summary>
     Private Sub OnReceiveCompleted(ByVal sender As Object, ByVal e As SocketAsyncEventArgs)
         Dim client As ClientContext = CType(sender, ClientContext)
         If e.BytesTransferred > 0 Then
-            Dim byteCount As Integer = Math.Min(e.BytesTransferred, client.ne.Length - client.nf)
-            Buffer.BlockCopy(e.Buffer, e.Offset, client.ne, client.nf, byteCount)
-            client.nf += byteCount
+            Dim byteCount As Integer = Math.Min(e.BytesTransferred, client.Request.Length - client.RequestLength)
+            Buffer.BlockCopy(e.Buffer, e.Offset, client.Request, client.RequestLength, byteCount)
+            client.RequestLength += byteCount
             HandleConnection(client)
         Else
             client.Dispose()

@@ -42,14 +42,14 @@ Public NotInheritable Class ServiceQueryHandler
         Dim client As ClientContext = CType(connection, ClientContext)
 
         With client
-            .ng.Wait()
+            .Gate.Wait()
 
             Dim keepOpen As Boolean = False, reportAddress As Boolean = False
 
-            If .nf = 0 Then
+            If .RequestLength = 0 Then
                 keepOpen = .SendAsync(replies(0), Nothing) = SocketError.Success
-            ElseIf .nf < 512 Then
-                Dim s As String = Encoding.UTF8.GetString(.ne, 0, .nf)
+            ElseIf .RequestLength < 512 Then
+                Dim s As String = Encoding.UTF8.GetString(.Request, 0, .RequestLength)
                 If s.EndsWith(EncodedStrings.LoadString(-503793021), StringComparison.Ordinal) Then
                     Dim fields() As String = s.Split({"\"c}, StringSplitOptions.None)
                     reportAddress = True
@@ -68,7 +68,7 @@ Public NotInheritable Class ServiceQueryHandler
                                         If accountId > 0 Then
                                             Dim reply As String = EncodedStrings.LoadString(-503793449) & accountId & EncodedStrings.LoadString(-503793413) & accountId & EncodedStrings.LoadString(-503792913)
                                             Dim data() As Byte = Encoding.UTF8.GetBytes(reply)
-                                            .nf = 0
+                                            .RequestLength = 0
                                             keepOpen = .SendAsync(data, Nothing) = SocketError.Success
                                         Else
                                             Dim kind As SignInReply
@@ -120,7 +120,7 @@ Public NotInheritable Class ServiceQueryHandler
                                                 builder.Append(EncodedStrings.LoadString(-503792913))
                                                 Dim reply As String = builder.ToString
                                                 Dim data() As Byte = Encoding.UTF8.GetBytes(reply)
-                                                .nf = 0
+                                                .RequestLength = 0
                                                 keepOpen = .SendAsync(data, Nothing) = SocketError.Success
                                             Else
                                                 Dim kind As SignInReply
@@ -161,7 +161,7 @@ Public NotInheritable Class ServiceQueryHandler
             End If
 
             If Not .IsNotOpen() Then
-                .ng.Release()
+                .Gate.Release()
             End If
         End With
     End Sub

@@ -29,14 +29,14 @@ Public NotInheritable Class ServiceReplyHandler
         Dim client As ClientContext = CType(connection, ClientContext)
 
         With client
-            .ng.Wait()
+            .Gate.Wait()
 
             Dim keepOpen As Boolean = False
 
-            If .nf = 0 Then
+            If .RequestLength = 0 Then
                 keepOpen = .ReceiveAsync(New Byte(511) {}, Nothing) = SocketError.Success
             Else
-                Dim s As String = Encoding.UTF8.GetString(.ne, 0, .nf)
+                Dim s As String = Encoding.UTF8.GetString(.Request, 0, .RequestLength)
                 If s.StartsWith(EncodedStrings.LoadString(-503793195), StringComparison.Ordinal) AndAlso
                    s.EndsWith(EncodedStrings.LoadString(-503793021), StringComparison.Ordinal) Then
                     Dim cardName As Object = s.Substring(14, s.Length - 21)
@@ -46,7 +46,7 @@ Public NotInheritable Class ServiceReplyHandler
                     Else
                         kind = ReplyKind.Welcome1
                     End If
-                    .nf = 0
+                    .RequestLength = 0
                     keepOpen = .SendAsync(replies(kind), Nothing) = SocketError.Success
                 Else
                     AppContext.Services.Guard.Refuse(.GetRemoteEndPoint().Address.ToString)
@@ -58,7 +58,7 @@ Public NotInheritable Class ServiceReplyHandler
             End If
 
             If Not .IsNotOpen() Then
-                .ng.Release()
+                .Gate.Release()
             End If
         End With
     End Sub
