@@ -19,7 +19,7 @@ Public NotInheritable Class Dispatcher
     ''' AddSession keeps the session item under a new SessionId and returns it; RemoveSession drops
     ''' the session whose id is item and returns the id, or 0 when none was kept.
     ''' </summary>
-    Public Function qk(ByVal kind As DispatchKind, ByRef item As Object) As Long
+    Public Function UpdateSessions(ByVal kind As DispatchKind, ByRef item As Object) As Long
         SyncLock sessions
             If kind = DispatchKind.AddSession Then
                 Dim session As EncryptedSession = CType(item, EncryptedSession)
@@ -40,7 +40,7 @@ Public NotInheritable Class Dispatcher
     ''' line to every other session and waits for the session's next chunk. Returns the number of
     ''' lines delivered.
     ''' </summary>
-    Public Function qk(ByVal message As OutgoingMessage) As Long
+    Public Function Dispatch(ByVal message As OutgoingMessage) As Long
         Dim session As EncryptedSession = Nothing
         Dim lines As Long
         SyncLock sessions

@@ -62,7 +62,7 @@ Public NotInheritable Class TcpListenerService
                 Dim started As Boolean = False
                 If .AttachSocket(acceptedSocket) = SocketError.Success Then
                     Dim item As Object = session
-                    If AppContext.Services.Chat.qk(Dispatcher.DispatchKind.AddSession, item) > 0 Then
+                    If AppContext.Services.Chat.UpdateSessions(Dispatcher.DispatchKind.AddSession, item) > 0 Then
                         .AddClosed(AddressOf OnClientClosed)
                         .AddDisconnectCompleted(AddressOf OnClientFinished)
                         .AddErrorOccurred(AddressOf OnClientFinished)
@@ -101,7 +101,7 @@ Public NotInheritable Class TcpListenerService
     Private Sub OnClientClosed(ByVal sender As Object, ByVal e As SocketAsyncEventArgs)
         Dim session As EncryptedSession = CType(sender, EncryptedSession)
         Dim id As Object = session.SessionId
-        AppContext.Services.Chat.qk(Dispatcher.DispatchKind.RemoveSession, id)
+        AppContext.Services.Chat.UpdateSessions(Dispatcher.DispatchKind.RemoveSession, id)
     End Sub
     Private Sub OnClientFinished(ByVal sender As Object, ByVal e As SocketAsyncEventArgs)
         Dim session As EncryptedSession = CType(sender, EncryptedSession)
@@ -116,7 +116,7 @@ Public NotInheritable Class TcpListenerService
             Dim data(byteCount - 1) As Byte
             Buffer.BlockCopy(e.Buffer, e.Offset, data, 0, byteCount)
             message.Chunks.Enqueue(data)
-            AppContext.Services.Chat.qk(message)
+            AppContext.Services.Chat.Dispatch(message)
         Else
             session.Dispose()
         End If

@@ -17,7 +17,7 @@ Public Class ChatTests
 
             first.Dispose()
             Threading.Thread.Sleep(300)
-            Assert.Equal(0L, AppContext.Services.Chat.qk(Dispatcher.DispatchKind.RemoveSession, CObj(1L)))
+            Assert.Equal(0L, AppContext.Services.Chat.UpdateSessions(Dispatcher.DispatchKind.RemoveSession, CObj(1L)))
             Send(second, secondKeys, "nobody" & vbLf)
             Threading.Thread.Sleep(300)
 
