@@ -1,14 +1,14 @@
 ''' <summary>
-''' State and seeding shared by the random generators; fy holds the generator's state words.
+''' State and seeding shared by the random generators; State holds the generator's state words.
 ''' </summary>
 Public MustInherit Class RandomGeneratorBase
 
 #Region "Variables"
-    Protected fy() As ULong
+    Protected State() As ULong
 #End Region
 #Region "Constructors"
     Protected Sub New(ByVal lastIndex As Integer)
-        ReDim fy(lastIndex)
+        ReDim State(lastIndex)
     End Sub
 #End Region
 #Region "Methods"
@@ -23,19 +23,19 @@ Public MustInherit Class RandomGeneratorBase
     ''' <summary>
     ''' Seeds from the clock.
     ''' </summary>
-    Protected Sub xk()
-        fz(CULng(DateTime.UtcNow.Ticks))
+    Protected Sub SeedFromClock()
+        SeedState(CULng(DateTime.UtcNow.Ticks))
     End Sub
     ''' <summary>
     ''' Fills every state word from one seed (splitmix64), so equal seeds give equal sequences.
     ''' </summary>
-    Protected Sub fz(ByVal seed As ULong)
-        For index As Integer = 0 To UBound(fy)
+    Protected Sub SeedState(ByVal seed As ULong)
+        For index As Integer = 0 To UBound(State)
             seed += &H9E3779B97F4A7C15UL
             Dim value As ULong = seed
             value = (value Xor (value >> 30)) * &HBF58476D1CE4E5B9UL
             value = (value Xor (value >> 27)) * &H94D049BB133111EBUL
-            fy(index) = value Xor (value >> 31)
+            State(index) = value Xor (value >> 31)
         Next
     End Sub
 #End Region

@@ -16,18 +16,18 @@ Public NotInheritable Class RandomSource
 #End Region
 #Region "Methods"
     Public Sub ResetToDefaultSeed()
-        xk()
-        fy(1) = fy(1) Or 1UL
-        fy(3) = fy(3) Or 1UL
+        SeedFromClock()
+        State(1) = State(1) Or 1UL
+        State(3) = State(3) Or 1UL
     End Sub
     Public Sub Seed(ByVal initstate As ULong)
-        fz(initstate)
-        fy(1) = fy(1) Or 1UL
-        fy(3) = fy(3) Or 1UL
+        SeedState(initstate)
+        State(1) = State(1) Or 1UL
+        State(3) = State(3) Or 1UL
     End Sub
     Public Overrides Function NextUInt32() As UInteger
-        Dim oldstate As ULong = fy(0)
-        fy(0) = oldstate * 6364136223846793005UL + fy(1)
+        Dim oldstate As ULong = State(0)
+        State(0) = oldstate * 6364136223846793005UL + State(1)
 
         Dim xorshifted As UInteger = CUInt(((oldstate >> 18) Xor oldstate) >> 27)
         Dim rot As Integer = CInt(oldstate >> 59)
@@ -36,10 +36,10 @@ Public NotInheritable Class RandomSource
         Return (xorshifted << -rot) Or (xorshifted >> rot)
     End Function
     Public Overrides Function NextUInt64() As ULong
-        Dim oldstate0 As ULong = fy(0), oldstate1 As ULong = fy(2)
+        Dim oldstate0 As ULong = State(0), oldstate1 As ULong = State(2)
         '! Modifies the state, both lo and hi
-        fy(0) = oldstate0 * 6364136223846793005UL + fy(1)
-        fy(2) = oldstate1 * 6364136223846793005UL + fy(3)
+        State(0) = oldstate0 * 6364136223846793005UL + State(1)
+        State(2) = oldstate1 * 6364136223846793005UL + State(3)
 
         '! Calculates an output with state and stream data
         Dim xorshifted0 As UInteger = CUInt(((oldstate0 >> 18) Xor oldstate0) >> 27)
