@@ -11,7 +11,7 @@ Public Class frmMain
 		Public ExtraArguments As String
 		Public MaxPlayers As Integer
 		Public HeartbeatInterval As Integer
-		Public ReconnectDelaySeconds As Double
+		Public ServerExpirySeconds As Double
 		Public ExecutablePaths() As String
 
 	End Structure
@@ -107,7 +107,7 @@ Public Class frmMain
 		currentSettings.ExtraArguments = ReadSetting(EncodedStrings.LoadString(-503796851), EncodedStrings.LoadString(-503797567), EncodedStrings.LoadString(-503797547), number)
 		currentSettings.MaxPlayers = ReadSetting(EncodedStrings.LoadString(-503797533), EncodedStrings.LoadString(-503797520), 25, 30, 100)
 		currentSettings.HeartbeatInterval = ReadSetting(EncodedStrings.LoadString(-503797533), EncodedStrings.LoadString(-503797759), 2000, 3000, 3600000)
-		currentSettings.ReconnectDelaySeconds = ReadSetting(EncodedStrings.LoadString(-503797729), EncodedStrings.LoadString(-503797715), 480.0, 600.0, 3600.0)
+		currentSettings.ServerExpirySeconds = ReadSetting(EncodedStrings.LoadString(-503797729), EncodedStrings.LoadString(-503797715), 480.0, 600.0, 3600.0)
 
 		' services
 		number = ReadSetting(EncodedStrings.LoadString(-503796851), EncodedStrings.LoadString(-503797699), 0, 15, 15)
@@ -199,20 +199,20 @@ Public Class frmMain
 
 		Dim result As Boolean
 
-		Dim ek As String
+		Dim stored As String
 		If (defaultValue) Then
-			ek = EncodedStrings.LoadString(-503802368)
+			stored = EncodedStrings.LoadString(-503802368)
 		Else
-			ek = EncodedStrings.LoadString(-503802344)
+			stored = EncodedStrings.LoadString(-503802344)
 		End If
 
 		' Only an exact ordinal match of one of the two tokens written by the Boolean WriteSetting
 		' counts. Any other stored text gives defaultValue, so both sets of tokens must stay
 		' identical.
-		ek = GetSetting(AppContext.ApplicationName, section, key, ek)
-		If ek.Equals(EncodedStrings.LoadString(-503802368), StringComparison.Ordinal) Then
+		stored = GetSetting(AppContext.ApplicationName, section, key, stored)
+		If stored.Equals(EncodedStrings.LoadString(-503802368), StringComparison.Ordinal) Then
 			result = True
-		ElseIf ek.Equals(EncodedStrings.LoadString(-503802344), StringComparison.Ordinal) Then
+		ElseIf stored.Equals(EncodedStrings.LoadString(-503802344), StringComparison.Ordinal) Then
 			result = False
 		Else
 			result = defaultValue
@@ -234,10 +234,10 @@ Public Class frmMain
 
 		Dim result As Integer
 
-		Dim ek As String = GetSetting(AppContext.ApplicationName, section, key, defaultValue.ToString(Globalization.CultureInfo.InvariantCulture))
+		Dim stored As String = GetSetting(AppContext.ApplicationName, section, key, defaultValue.ToString(Globalization.CultureInfo.InvariantCulture))
 		' NumberStyles.None rejects signs, spaces and group separators. So "-5" or " 40" is not
 		' clamped to the minimum; it falls back to defaultValue.
-		If Integer.TryParse(ek, Globalization.NumberStyles.None, Globalization.CultureInfo.InvariantCulture, result) Then
+		If Integer.TryParse(stored, Globalization.NumberStyles.None, Globalization.CultureInfo.InvariantCulture, result) Then
 			If result < minimumValue Then
 				result = minimumValue
 			ElseIf result > maximumValue Then
@@ -263,10 +263,10 @@ Public Class frmMain
 
 		Dim result As Double
 
-		Dim ek As String = GetSetting(AppContext.ApplicationName, section, key, defaultValue.ToString(Globalization.CultureInfo.InvariantCulture))
+		Dim stored As String = GetSetting(AppContext.ApplicationName, section, key, defaultValue.ToString(Globalization.CultureInfo.InvariantCulture))
 		' Only a decimal point is allowed: no sign, exponent or spaces. The invariant culture
 		' matches the Double WriteSetting, so values round-trip whatever the user's locale.
-		If Double.TryParse(ek, Globalization.NumberStyles.AllowDecimalPoint, Globalization.CultureInfo.InvariantCulture, result) Then
+		If Double.TryParse(stored, Globalization.NumberStyles.AllowDecimalPoint, Globalization.CultureInfo.InvariantCulture, result) Then
 			If result < minimumValue Then
 				result = minimumValue
 			ElseIf result > maximumValue Then
@@ -449,7 +449,7 @@ Public Class frmMain
 		services.ExtraArguments = currentSettings.ExtraArguments.Split(New String() {EncodedStrings.LoadString(-503799310)}, StringSplitOptions.RemoveEmptyEntries)
 		services.Guard.PlayerLimit = currentSettings.MaxPlayers
 		services.Guard.HoldMilliseconds = currentSettings.HeartbeatInterval
-		services.Store.ExpirySeconds = currentSettings.ReconnectDelaySeconds
+		services.Store.ExpirySeconds = currentSettings.ServerExpirySeconds
 
 		' write control settings to configuration object
 		Dim launch As LaunchState = AppContext.Launch
@@ -571,7 +571,7 @@ Public Class frmMain
 		WriteSetting(EncodedStrings.LoadString(-503796851), EncodedStrings.LoadString(-503797567), currentSettings.ExtraArguments)
 		WriteSetting(EncodedStrings.LoadString(-503797533), EncodedStrings.LoadString(-503797520), currentSettings.MaxPlayers)
 		WriteSetting(EncodedStrings.LoadString(-503797533), EncodedStrings.LoadString(-503797759), currentSettings.HeartbeatInterval)
-		WriteSetting(EncodedStrings.LoadString(-503797729), EncodedStrings.LoadString(-503797715), currentSettings.ReconnectDelaySeconds)
+		WriteSetting(EncodedStrings.LoadString(-503797729), EncodedStrings.LoadString(-503797715), currentSettings.ServerExpirySeconds)
 
 		' services
 		Dim number As Integer = CInt(GetServiceFlags())
