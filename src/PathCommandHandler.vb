@@ -49,21 +49,21 @@ Public NotInheritable Class PathCommandHandler
                     End If
 
                     If canParse Then
-                        Dim accountIndex As Integer = HelperUtilities.FindValue(fields, 1, EncodedStrings.LoadString(-503793007))
-                        If accountIndex = -1 Then
-                            accountIndex = 0
+                        Dim formatIndex As Integer = HelperUtilities.FindValue(fields, 1, EncodedStrings.LoadString(-503793007))
+                        If formatIndex = -1 Then
+                            formatIndex = 0
                         End If
-                        Dim playerIndex As Integer = HelperUtilities.FindValue(fields, 1, EncodedStrings.LoadString(-503792977))
-                        If playerIndex >= 0 AndAlso AppContext.Services.Store.IsValidToken(sessionVersion, fields(playerIndex)) Then
-                            Dim responseIndex As Integer = HelperUtilities.FindValue(fields, playerIndex + 1, EncodedStrings.LoadString(-503792964))
+                        Dim tokenIndex As Integer = HelperUtilities.FindValue(fields, 1, EncodedStrings.LoadString(-503792977))
+                        If tokenIndex >= 0 AndAlso AppContext.Services.Store.IsValidToken(sessionVersion, fields(tokenIndex)) Then
+                            Dim responseIndex As Integer = HelperUtilities.FindValue(fields, tokenIndex + 1, EncodedStrings.LoadString(-503792964))
                             If responseIndex >= 0 Then
-                                Dim serverIndex As Integer = HelperUtilities.FindValue(fields, 1, EncodedStrings.LoadString(-503792951))
-                                If serverIndex >= 0 Then
-                                    Dim characterIndex As Integer = HelperUtilities.FindValue(fields, serverIndex + 1, EncodedStrings.LoadString(-503792344))
-                                    If characterIndex >= 0 Then
-                                        Dim cardIndex As Integer = HelperUtilities.FindValue(fields, characterIndex + 1, EncodedStrings.LoadString(-503792346))
-                                        If cardIndex >= 0 Then
-                                            Dim selection As Object = New String() {fields(serverIndex), fields(characterIndex), fields(cardIndex), fields(accountIndex)}
+                                Dim gameIndex As Integer = HelperUtilities.FindValue(fields, 1, EncodedStrings.LoadString(-503792951))
+                                If gameIndex >= 0 Then
+                                    Dim hostIndex As Integer = HelperUtilities.FindValue(fields, gameIndex + 1, EncodedStrings.LoadString(-503792344))
+                                    If hostIndex >= 0 Then
+                                        Dim pathIndex As Integer = HelperUtilities.FindValue(fields, hostIndex + 1, EncodedStrings.LoadString(-503792346))
+                                        If pathIndex >= 0 Then
+                                            Dim selection As Object = New String() {fields(gameIndex), fields(hostIndex), fields(pathIndex), fields(formatIndex)}
                                             If AppContext.Services.Store.Execute(ClientSessionStore.CommandKind.ListServers, selection) > 0 Then
                                                 reportAddress = False
                                                 Dim reply() As Byte = CType(selection, Byte())

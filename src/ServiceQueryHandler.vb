@@ -58,12 +58,12 @@ Public NotInheritable Class ServiceQueryHandler
                         If s.StartsWith(EncodedStrings.LoadString(-503793503), StringComparison.Ordinal) Then
                             Dim userIndex As Integer = HelperUtilities.FindValue(fields, 3, EncodedStrings.LoadString(-503793487))
                             If userIndex >= 0 Then
-                                Dim passwordIndex As Integer = HelperUtilities.FindValue(fields, userIndex + 1, EncodedStrings.LoadString(-503793459))
-                                If passwordIndex >= 0 Then
-                                    Dim extraIndex As Integer = HelperUtilities.FindValue(fields, passwordIndex + 1, EncodedStrings.LoadString(-503793466))
-                                    If extraIndex >= 0 Then
+                                Dim emailIndex As Integer = HelperUtilities.FindValue(fields, userIndex + 1, EncodedStrings.LoadString(-503793459))
+                                If emailIndex >= 0 Then
+                                    Dim passwordIndex As Integer = HelperUtilities.FindValue(fields, emailIndex + 1, EncodedStrings.LoadString(-503793466))
+                                    If passwordIndex >= 0 Then
                                         reportAddress = False
-                                        Dim credentials As Object = New String() {fields(userIndex), fields(passwordIndex), fields(extraIndex)}
+                                        Dim credentials As Object = New String() {fields(userIndex), fields(emailIndex), fields(passwordIndex)}
                                         Dim accountId As Long = AppContext.Services.Store.Execute(ClientSessionStore.CommandKind.Register, credentials)
                                         If accountId > 0 Then
                                             Dim reply As String = EncodedStrings.LoadString(-503793449) & accountId & EncodedStrings.LoadString(-503793413) & accountId & EncodedStrings.LoadString(-503792913)
@@ -88,9 +88,9 @@ Public NotInheritable Class ServiceQueryHandler
                             If nameIndex >= 0 Then
                                 Dim mailIndex As Integer = HelperUtilities.FindValue(fields, nameIndex + 1, EncodedStrings.LoadString(-503793621))
                                 If mailIndex >= 0 Then
-                                    Dim passwordIndex As Integer = HelperUtilities.FindValue(fields, mailIndex + 1, EncodedStrings.LoadString(-503793628))
-                                    If passwordIndex = -1 Then
-                                        passwordIndex = 0
+                                    Dim idIndex As Integer = HelperUtilities.FindValue(fields, mailIndex + 1, EncodedStrings.LoadString(-503793628))
+                                    If idIndex = -1 Then
+                                        idIndex = 0
                                     End If
                                     Dim secretIndex As Integer = HelperUtilities.FindValue(fields, mailIndex + 1, EncodedStrings.LoadString(-503793613))
                                     If secretIndex >= 0 Then
@@ -99,7 +99,7 @@ Public NotInheritable Class ServiceQueryHandler
                                             reportAddress = False
                                             Dim domain As String = fields(mailIndex).Substring(atIndex + 1)
                                             Dim mailbox As String = fields(mailIndex).Substring(0, atIndex)
-                                            Dim account As Object = New String() {fields(passwordIndex), domain, mailbox, sessionKeys(0), fields(secretIndex), fields(nameIndex)}
+                                            Dim account As Object = New String() {fields(idIndex), domain, mailbox, sessionKeys(0), fields(secretIndex), fields(nameIndex)}
                                             Dim accountId As Long = AppContext.Services.Store.Execute(ClientSessionStore.CommandKind.Login, account)
                                             If accountId > 0 Then
                                                 Dim builder As New StringBuilder(512)

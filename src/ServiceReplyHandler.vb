@@ -39,9 +39,9 @@ Public NotInheritable Class ServiceReplyHandler
                 Dim s As String = Encoding.UTF8.GetString(.Request, 0, .RequestLength)
                 If s.StartsWith(EncodedStrings.LoadString(-503793195), StringComparison.Ordinal) AndAlso
                    s.EndsWith(EncodedStrings.LoadString(-503793021), StringComparison.Ordinal) Then
-                    Dim cardName As Object = s.Substring(14, s.Length - 21)
+                    Dim email As Object = s.Substring(14, s.Length - 21)
                     Dim kind As ReplyKind
-                    If AppContext.Services.Store.Execute(ClientSessionStore.CommandKind.LookupEmail, cardName) > 0 Then
+                    If AppContext.Services.Store.Execute(ClientSessionStore.CommandKind.LookupEmail, email) > 0 Then
                         kind = ReplyKind.Login
                     Else
                         kind = ReplyKind.Welcome1
