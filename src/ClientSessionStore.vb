@@ -139,14 +139,14 @@ Partial Public NotInheritable Class ClientSessionStore
 						server.Path = fields(4)
 						server.Owner = fields(5)
 						server.Tag = fields(6)
-						server.Score = clock.Elapsed.TotalSeconds
+						server.LastSeen = clock.Elapsed.TotalSeconds
 					End If
 				Case CommandKind.TouchServer
 					Dim address As String = CType(data, String)
 					If serverIds.ContainsKey(address) Then
 						result = serverIds.Item(address)
 						Dim server As ServerInfo = servers.Item(result)
-						server.Score = clock.Elapsed.TotalSeconds
+						server.LastSeen = clock.Elapsed.TotalSeconds
 					Else
 						result = -4L
 					End If
@@ -229,7 +229,7 @@ Partial Public NotInheritable Class ClientSessionStore
 						Dim expired As Queue(Of ServerInfo)
 						expired = New Queue(Of ServerInfo)
 						For Each entry As KeyValuePair(Of Long, ServerInfo) In servers
-							If (elapsed - entry.Value.Score) >= ExpirySeconds Then
+							If (elapsed - entry.Value.LastSeen) >= ExpirySeconds Then
 								expired.Enqueue(entry.Value)
 							End If
 						Next

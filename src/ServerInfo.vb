@@ -3,6 +3,6 @@ Public NotInheritable Class ServerInfo
     Public Id As Long
     Public Payload() As Byte
     Public Name, Host, Path, Owner, Tag As String
-    Public Score As Double
+    Public LastSeen As Double
 #End Region
 End Class
