@@ -235,8 +235,7 @@ Partial Public NotInheritable Class ClientSessionStore
 						Next
 						If expired.Count > 0 Then
 							Do
-								Dim dequeued As ServerInfo = expired.Dequeue
-								Dim server As ServerInfo = dequeued
+								Dim server As ServerInfo = expired.Dequeue
 								Dim address As StringBuilder
 								address = New StringBuilder(32)
 								address.Append(server.Payload(0))
