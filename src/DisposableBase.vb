@@ -9,6 +9,6 @@ Public MustInherit Class DisposableBase
         Release(True)
         GC.SuppressFinalize(Me)
     End Sub
-    Protected MustOverride Sub Release(ByVal e As Boolean)
+    Protected MustOverride Sub Release(ByVal disposing As Boolean)
 #End Region
 End Class

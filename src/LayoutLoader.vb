@@ -153,7 +153,7 @@ Finish:
 
     ' ====================================================================
     Protected Overrides Sub Release(
-                                    ByVal e As Boolean
+                                    ByVal disposing As Boolean
                                 )
         ' elements is the marker of loaded state, so calling Release again does nothing.
         If Me.elements Is Nothing = False Then
@@ -167,21 +167,21 @@ Finish:
 
     ' ====================================================================
     Private Function LoadFile(
-                                ByVal e As String
+                                ByVal path As String
                             ) As Boolean
         ' 4 << 10 = 4096 bytes. Shorter files are not parsed.
         Const minimumLength As Integer = (4 << 10)
 
         Dim loaded As Boolean
 
-        If File.Exists(e) Then
+        If File.Exists(path) Then
 
             Dim stream As FileStream
 
             Try
                 ' Open failures such as access denied or a locked file are swallowed and give
                 ' False.
-                stream = New FileStream(e, FileMode.Open, FileAccess.Read)
+                stream = New FileStream(path, FileMode.Open, FileAccess.Read)
             Catch
                 stream = Nothing
             End Try
@@ -345,7 +345,7 @@ Fail:
 
     ' ====================================================================
     Private Function SaveFile(
-                                    ByRef e As String
+                                    ByVal path As String
                                 ) As Boolean
         Dim stream As FileStream
         Dim saved As Boolean
@@ -353,7 +353,7 @@ Fail:
 
         Try
             ' FileMode.Create truncates an existing file, so the layout is rewritten in place.
-            stream = New FileStream(e, FileMode.Create, FileAccess.Write)
+            stream = New FileStream(path, FileMode.Create, FileAccess.Write)
         Catch
             stream = Nothing
         End Try
@@ -1863,32 +1863,32 @@ Done:   Return result
 
         ' ----------------------------------------------------------------
         Public Sub Add(
-                        ByVal e As Element
+                        ByVal item As Element
                     )
-            Me.Items.Add(e)
+            Me.Items.Add(item)
         End Sub
 
         ' ----------------------------------------------------------------
         Public Function Contains(
-                            ByVal e As String
+                            ByVal name As String
                             ) As Boolean
-            Return Me.ByName.ContainsKey(e)
+            Return Me.ByName.ContainsKey(name)
         End Function
 
         ' ----------------------------------------------------------------
         Public Function Find(
-                        ByVal e As String
+                        ByVal name As String
                         ) As Element
             ' Throws KeyNotFoundException for unknown names; callers check Contains first.
-            Return Me.ByName(e)
+            Return Me.ByName(name)
         End Function
 
         ' ----------------------------------------------------------------
         Public Function [Get](
-                            ByVal e As Integer
+                            ByVal index As Integer
                             ) As Element
             ' The index is 0-based, while placement Ids are 1-based.
-            Return Me.Items(e)
+            Return Me.Items(index)
         End Function
 
         ' ----------------------------------------------------------------
