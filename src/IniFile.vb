@@ -86,11 +86,11 @@ Partial Public NotInheritable Class IniFile
     ' The file name suffix selects the format. It picks the comment marker here and in Save, and
     ' in global files values are neither quoted nor checked as numbers.
     Dim globalSetting As Boolean = settingsFile.EndsWith(EncodedStrings.LoadString(-503799303), StringComparison.OrdinalIgnoreCase)
-    Dim sectionStart As String
+    Dim commentMarker As String
     If globalSetting Then
-      sectionStart = EncodedStrings.LoadString(-503799310)
+      commentMarker = EncodedStrings.LoadString(-503799310)
     Else
-      sectionStart = EncodedStrings.LoadString(-503799542)
+      commentMarker = EncodedStrings.LoadString(-503799542)
     End If
     Dim section As String = String.Empty
     Dim isValid As Boolean = True
@@ -106,10 +106,10 @@ Partial Public NotInheritable Class IniFile
 
         If line.Length > 0 Then
 
-          If line.StartsWith(sectionStart, StringComparison.Ordinal) Then
+          If line.StartsWith(commentMarker, StringComparison.Ordinal) Then
 
             ' This is a commentary line.
-            Dim comment As String = line.Substring(sectionStart.Length).TrimStart(Me.mTrailChars)
+            Dim comment As String = line.Substring(commentMarker.Length).TrimStart(Me.mTrailChars)
             If comment.Length > 0 Then
               ' Comment entries are keyed by the entry count at that point. Only non-empty
               ' comments are stored and blank lines are not stored at all, so Save rebuilds the
@@ -135,8 +135,8 @@ Partial Public NotInheritable Class IniFile
                 ' Text after the closing bracket is accepted only when it starts with the comment
                 ' marker; it then becomes the section's comment.
                 sectionTitle = line.Substring(commentPos + 1).TrimStart(Me.mTrailChars)
-                If sectionTitle.StartsWith(sectionStart, StringComparison.Ordinal) Then
-                  sectionTitle = sectionTitle.Substring(sectionStart.Length).TrimStart(Me.mTrailChars)
+                If sectionTitle.StartsWith(commentMarker, StringComparison.Ordinal) Then
+                  sectionTitle = sectionTitle.Substring(commentMarker.Length).TrimStart(Me.mTrailChars)
                   section = line.Substring(1, commentPos - 1)
                   hasSection = True
                 End If
@@ -174,10 +174,10 @@ Partial Public NotInheritable Class IniFile
               Dim settingValue As String = line.Substring(equalPos + 1).TrimStart(Me.mTrailChars)
               ' Everything after the first comment marker in the value becomes the setting's
               ' comment.
-              equalPos = settingValue.IndexOf(sectionStart, StringComparison.Ordinal)
+              equalPos = settingValue.IndexOf(commentMarker, StringComparison.Ordinal)
               Dim settingTitle As String
               If equalPos >= 0 Then
-                settingTitle = settingValue.Substring(equalPos + sectionStart.Length).TrimStart(Me.mTrailChars)
+                settingTitle = settingValue.Substring(equalPos + commentMarker.Length).TrimStart(Me.mTrailChars)
                 settingValue = settingValue.Substring(0, equalPos).TrimEnd(Me.mTrailChars)
               Else
                 settingTitle = String.Empty
@@ -321,11 +321,11 @@ Partial Public NotInheritable Class IniFile
         Return False
       End Try
 
-      Dim sectionStart As String
+      Dim commentMarker As String
       If (Me.mSettingsPath.EndsWith(EncodedStrings.LoadString(-503799303), StringComparison.OrdinalIgnoreCase)) Then
-        sectionStart = EncodedStrings.LoadString(-503799310)
+        commentMarker = EncodedStrings.LoadString(-503799310)
       Else
-        sectionStart = EncodedStrings.LoadString(-503799542)
+        commentMarker = EncodedStrings.LoadString(-503799542)
       End If
 
       Dim itemType As LineKind
@@ -349,14 +349,14 @@ Partial Public NotInheritable Class IniFile
             If (lineCount > 0 And Not (itemType = LineKind.Comment)) Then
               stream.WriteLine()
             End If
-            stream.WriteLine(sectionStart & EncodedStrings.LoadString(-503792027) & .Comment)
+            stream.WriteLine(commentMarker & EncodedStrings.LoadString(-503792027) & .Comment)
             itemType = LineKind.Comment
 
           ElseIf .IsSectionLine() Then
 
             writeTitle = EncodedStrings.LoadString(-503799547) & .SectionName & EncodedStrings.LoadString(-503799523)
             If (.Comment.Length > 0) Then
-              writeTitle = writeTitle & EncodedStrings.LoadString(-503792027) & sectionStart & EncodedStrings.LoadString(-503792027) & .Comment
+              writeTitle = writeTitle & EncodedStrings.LoadString(-503792027) & commentMarker & EncodedStrings.LoadString(-503792027) & .Comment
             End If
             ' Every section after the first written line is preceded by a blank line.
             If lineCount > 0 Then
@@ -380,7 +380,7 @@ Partial Public NotInheritable Class IniFile
             End If
 
             If (.Comment.Length > 0) Then
-              writeTitle = writeTitle & EncodedStrings.LoadString(-503792027) & sectionStart & EncodedStrings.LoadString(-503792027) & .Comment
+              writeTitle = writeTitle & EncodedStrings.LoadString(-503792027) & commentMarker & EncodedStrings.LoadString(-503792027) & .Comment
             End If
             ' A key that directly follows a comment gets a blank line between them.
             If (lineCount > 0 And itemType = LineKind.Comment) Then
