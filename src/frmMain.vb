@@ -101,20 +101,19 @@ Public Class frmMain
 		TxtMotdOp.Text = ReadSetting(EncodedStrings.LoadString(-503796798), EncodedStrings.LoadString(-503796900), EncodedStrings.LoadString(-503792027), EncodedStrings.LoadString(-503796885), 512)
 		TxtMotd3.Text = ReadSetting(EncodedStrings.LoadString(-503796798), EncodedStrings.LoadString(-503797601), EncodedStrings.LoadString(-503792027), EncodedStrings.LoadString(-503797592), 512)
 
-		Dim number As Integer = 23
 		' Capped at 23 characters. Longer stored text falls back to the default. ApplySettings
 		' splits this text into separate entries.
-		currentSettings.ExtraArguments = ReadSetting(EncodedStrings.LoadString(-503796851), EncodedStrings.LoadString(-503797567), EncodedStrings.LoadString(-503797547), number)
+		currentSettings.ExtraArguments = ReadSetting(EncodedStrings.LoadString(-503796851), EncodedStrings.LoadString(-503797567), EncodedStrings.LoadString(-503797547), 23)
 		currentSettings.MaxPlayers = ReadSetting(EncodedStrings.LoadString(-503797533), EncodedStrings.LoadString(-503797520), 25, 30, 100)
 		currentSettings.HeartbeatInterval = ReadSetting(EncodedStrings.LoadString(-503797533), EncodedStrings.LoadString(-503797759), 2000, 3000, 3600000)
 		currentSettings.ServerExpirySeconds = ReadSetting(EncodedStrings.LoadString(-503797729), EncodedStrings.LoadString(-503797715), 480.0, 600.0, 3600.0)
 
 		' services
-		number = ReadSetting(EncodedStrings.LoadString(-503796851), EncodedStrings.LoadString(-503797699), 0, 15, 15)
-		ChkDirectory.Checked = (number And 1) <> 0
-		ChkGamespy.Checked = (number And 2) <> 0
-		ChkHttp.Checked = (number And 4) <> 0
-		ChkIrc.Checked = (number And 8) <> 0
+		Dim number As Integer = ReadSetting(EncodedStrings.LoadString(-503796851), EncodedStrings.LoadString(-503797699), 0, 15, 15)
+		ChkDirectory.Checked = (number And ServiceFlags.Directory) <> 0
+		ChkGamespy.Checked = (number And ServiceFlags.Gamespy) <> 0
+		ChkHttp.Checked = (number And ServiceFlags.Http) <> 0
+		ChkIrc.Checked = (number And ServiceFlags.Irc) <> 0
 
 		TxtDirectory.Text = ReadSetting(EncodedStrings.LoadString(-503797688), EncodedStrings.LoadString(-503797665), EncodedStrings.LoadString(-503796824), 15)
 		TxtGamespy.Text = ReadSetting(EncodedStrings.LoadString(-503797688), EncodedStrings.LoadString(-503797729), EncodedStrings.LoadString(-503796824), 15)
@@ -131,11 +130,9 @@ Public Class frmMain
 		LblPathServer3.Text = ReadPathSetting(EncodedStrings.LoadString(-503797292))
 
 		' options
-		stringValue = EncodedStrings.LoadString(-503797278)
-		number = 9
 		' The resolution text is capped at 9 characters. ApplySettings falls back to the same
 		' default if the text does not parse as two numbers.
-		CbResolution.Text = ReadSetting(EncodedStrings.LoadString(-503797261), EncodedStrings.LoadString(-503797500), stringValue, number)
+		CbResolution.Text = ReadSetting(EncodedStrings.LoadString(-503797261), EncodedStrings.LoadString(-503797500), EncodedStrings.LoadString(-503797278), 9)
 		ChkSoftware.Checked = ReadSetting(EncodedStrings.LoadString(-503797261), EncodedStrings.LoadString(-503797481), False)
 		ChkWindowed.Checked = ReadSetting(EncodedStrings.LoadString(-503797261), EncodedStrings.LoadString(-503797468), False)
 		ChkBackdrop.Checked = ReadSetting(EncodedStrings.LoadString(-503797261), EncodedStrings.LoadString(-503797451), True)
@@ -150,7 +147,7 @@ Public Class frmMain
 		currentSettings.ExecutablePaths = New String() {Nothing, ReadSetting(EncodedStrings.LoadString(-503802237), EncodedStrings.LoadString(-503802220), EncodedStrings.LoadString(-503802207), 64), ReadSetting(EncodedStrings.LoadString(-503802237), EncodedStrings.LoadString(-503796965), EncodedStrings.LoadString(-503802179), 64), ReadSetting(EncodedStrings.LoadString(-503802237), EncodedStrings.LoadString(-503796900), EncodedStrings.LoadString(-503802163), 64), ReadSetting(EncodedStrings.LoadString(-503802237), EncodedStrings.LoadString(-503797601), EncodedStrings.LoadString(-503802150), 64), ReadSetting(EncodedStrings.LoadString(-503802237), EncodedStrings.LoadString(-503802154), EncodedStrings.LoadString(-503802137), 64)}
 
 		' finally restore selected application
-		number = ReadSetting(EncodedStrings.LoadString(-503797261), EncodedStrings.LoadString(-503797699), 1, 5, 9)
+		number = ReadSetting(EncodedStrings.LoadString(-503797261), EncodedStrings.LoadString(-503797699), ProcessRole.client1, ProcessRole.services, ProcessRole.server3)
 		FillApplications()
 		SelectApplication(number)
 
@@ -369,7 +366,7 @@ Public Class frmMain
 		Dim items As ComboBox.ObjectCollection = CbApplication.Items
 		items.Clear()
 
-		items.Add(currentSettings.ExecutablePaths(5))
+		items.Add(currentSettings.ExecutablePaths(ProcessRole.services))
 
 		' client and server exist?
 		AddApplication(roles, ProcessRole.client1, LblPathClient1)
@@ -398,7 +395,7 @@ Public Class frmMain
 			Dim itemText As String
 			' Roles below 5 index ExecutablePaths directly. Higher roles are shifted down by 5 and
 			' take the other suffix, so a role value of 7 shares the name in ExecutablePaths(2).
-			If role < 5 Then
+			If role < ProcessRole.services Then
 				itemText = currentSettings.ExecutablePaths(role) & EncodedStrings.LoadString(-503802324)
 			Else
 				itemText = currentSettings.ExecutablePaths(role - 5) & EncodedStrings.LoadString(-503802308)
