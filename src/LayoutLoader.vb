@@ -304,7 +304,6 @@ Fail:
 
         Dim index As Integer
         Dim offset As Integer
-        Dim done As Boolean
 
         offset = Me.header.Size()
 
@@ -337,9 +336,7 @@ Fail:
             .ElementCount = Me.elements.Count()
         End With
 
-        done = True
-
-        Return done
+        Return True
 
     End Function
 
@@ -1019,12 +1016,8 @@ Done:   Return result
 
         ' ----------------------------------------------------------------
         Public Overrides Function Size() As Integer
-            Dim total As Integer
-
             ' Minimum, Maximum, Position, Step and Thickness make 20 fixed bytes.
-            total = (MyBase.BaseSize() + 20 + Me.Track.Size() + Me.Label.Size())
-
-            Return total
+            Return MyBase.BaseSize() + 20 + Me.Track.Size() + Me.Label.Size()
         End Function
 
         ' ----------------------------------------------------------------
@@ -1086,12 +1079,8 @@ Done:   Return result
 
         ' ----------------------------------------------------------------
         Public Overrides Function Size() As Integer
-            Dim total As Integer
-
             ' Four Int32 fields, 16 bytes.
-            total = ((1 << 2) * 4)
-
-            Return total
+            Return 16
         End Function
 
         ' ----------------------------------------------------------------
@@ -1127,12 +1116,8 @@ Done:   Return result
 
         ' ----------------------------------------------------------------
         Public Overrides Function Size() As Integer
-            Dim total As Integer
-
             ' A 4-byte count plus 16 bytes per placement.
-            total = (4 + (Me.Items.Length * ((1 << 2) * 4)))
-
-            Return total
+            Return 4 + (Me.Items.Length * 16)
         End Function
 
         ' ----------------------------------------------------------------
@@ -1182,12 +1167,8 @@ Done:   Return result
 
         ' ----------------------------------------------------------------
         Public Overrides Function Size() As Integer
-            Dim total As Integer
-
             ' 20 fixed bytes (eight 16-bit fields and the 32-bit length) plus the data.
-            total = (20 + Me.Length)
-
-            Return total
+            Return 20 + Me.Length
         End Function
 
         ' ----------------------------------------------------------------
@@ -1238,13 +1219,9 @@ Done:   Return result
 
         ' ----------------------------------------------------------------
         Public Overrides Function Size() As Integer
-            Dim total As Integer
-
             ' A 4-byte length prefix plus the bytes. A count of zero or less reads as empty and is
             ' written back as 0.
-            total = (4 + Me.Bytes.Length)
-
-            Return total
+            Return 4 + Me.Bytes.Length
         End Function
 
         ' ----------------------------------------------------------------
@@ -1286,12 +1263,8 @@ Done:   Return result
 
         ' ----------------------------------------------------------------
         Public Overrides Function Size() As Integer
-            Dim total As Integer
-
             ' Foreground, Background, Alignment, Indent and MaxLength make 20 fixed bytes.
-            total = (MyBase.BaseSize() + 20 + Me.FontData.Size() + Me.Content.Size())
-
-            Return total
+            Return MyBase.BaseSize() + 20 + Me.FontData.Size() + Me.Content.Size()
         End Function
 
         ' ----------------------------------------------------------------
@@ -1341,12 +1314,8 @@ Done:   Return result
 
         ' ----------------------------------------------------------------
         Public Overrides Function Size() As Integer
-            Dim total As Integer
-
             ' A 4-byte count plus 4 bytes per index.
-            total = (4 + (Me.Values.Length * (1 << 2)))
-
-            Return total
+            Return 4 + (Me.Values.Length * 4)
         End Function
 
         ' ----------------------------------------------------------------
@@ -1398,11 +1367,7 @@ Done:   Return result
 
         ' ----------------------------------------------------------------
         Public Overrides Function Size() As Integer
-            Dim total As Integer
-
-            total = (1 << 2)
-
-            Return total
+            Return 4
         End Function
 
         ' ----------------------------------------------------------------
@@ -1433,13 +1398,9 @@ Done:   Return result
 
         ' ----------------------------------------------------------------
         Public Overrides Function Size() As Integer
-            Dim total As Integer
-
             ' 22 fixed bytes (five UInt32 values and one UInt16) plus the 18-byte palette and the
             ' variable parts.
-            total = (MyBase.BaseSize() + (14 + (2 << 2)) + Me.Image.Size() + Me.Caption.Size() + Me.Palette.Length + Me.Subtitle.Size() + Me.States.Size() + Me.Transitions.Size() + Me.Frames.Size())
-
-            Return total
+            Return MyBase.BaseSize() + 22 + Me.Image.Size() + Me.Caption.Size() + Me.Palette.Length + Me.Subtitle.Size() + Me.States.Size() + Me.Transitions.Size() + Me.Frames.Size()
         End Function
 
         ' ----------------------------------------------------------------
@@ -1452,8 +1413,7 @@ Done:   Return result
             Me.Pressed = e.ReadUInt32()
             Me.Disabled = e.ReadUInt32()
             Me.Caption = New Text2(e)
-            ' (1 << 1) * 9 = 18 bytes.
-            Me.Palette = e.ReadBytes(((1 << 1) * 9))
+            Me.Palette = e.ReadBytes(18)
             Me.Subtitle = New Text2(e)
             Me.Checked = e.ReadUInt32()
             Me.Sequence = e.ReadUInt16()
@@ -1502,11 +1462,7 @@ Done:   Return result
 
         ' ----------------------------------------------------------------
         Public Overrides Function Size() As Integer
-            Dim total As Integer
-
-            total = (4 + System.Text.Encoding.UTF8.GetByteCount(Me.Value))
-
-            Return total
+            Return 4 + System.Text.Encoding.UTF8.GetByteCount(Me.Value)
         End Function
 
         ' ----------------------------------------------------------------
@@ -1551,12 +1507,8 @@ Done:   Return result
 
         ' ----------------------------------------------------------------
         Public Overrides Function Size() As Integer
-            Dim total As Integer
-
             ' 22 fixed bytes: seven UInt16 values and two UInt32 values.
-            total = (MyBase.BaseSize() + 22 + Me.Content.Size())
-
-            Return total
+            Return MyBase.BaseSize() + 22 + Me.Content.Size()
         End Function
 
         ' ----------------------------------------------------------------
@@ -1613,11 +1565,7 @@ Done:   Return result
 
         ' ----------------------------------------------------------------
         Public Overrides Function Size() As Integer
-            Dim total As Integer
-
-            total = (Me.Key.Size() + 4)
-
-            Return total
+            Return Me.Key.Size() + 4
         End Function
 
         ' ----------------------------------------------------------------
@@ -1658,7 +1606,7 @@ Done:   Return result
 
             If count > 0 Then
                 ' A 4-byte count plus the size of each entry.
-                sum = (1 << 2)
+                sum = 4
 
                 For index As Integer = 0 To (count - 1)
                     sum += Me.Entries(index).Size()
@@ -1666,7 +1614,7 @@ Done:   Return result
 
                 total = sum
             Else
-                total = (1 << 2)
+                total = 4
             End If
 
             Return total
@@ -1718,18 +1666,14 @@ Done:   Return result
 
         ' ----------------------------------------------------------------
         Public Overrides Function Size() As Integer
-            Dim total As Integer
-
             ' A 4-byte signature plus 2 + 2 + 2 + 4 bytes.
-            total = 14
-
-            Return total
+            Return 14
         End Function
 
         ' ----------------------------------------------------------------
         Public Overrides Sub Read(ByVal e As BinaryReader)
             Me.Offset = CInt(e.BaseStream.Position)
-            Me.Signature = System.Text.Encoding.UTF8.GetString(e.ReadBytes(1 << 2))
+            Me.Signature = System.Text.Encoding.UTF8.GetString(e.ReadBytes(4))
             Me.Version = e.ReadInt16()
             Me.Flags = e.ReadUInt16()
             Me.Count = e.ReadInt16()
@@ -1758,12 +1702,8 @@ Done:   Return result
 
         ' ----------------------------------------------------------------
         Public Overrides Function Size() As Integer
-            Dim total As Integer
-
             ' Width and Height (2 bytes each) plus Color (4 bytes).
-            total = (MyBase.BaseSize() + 8)
-
-            Return total
+            Return MyBase.BaseSize() + 8
         End Function
 
         ' ----------------------------------------------------------------
@@ -1802,12 +1742,8 @@ Done:   Return result
 
         ' ----------------------------------------------------------------
         Public Overrides Function Size() As Integer
-            Dim total As Integer
-
             ' Five UInt32 values make the 20 fixed bytes.
-            total = (MyBase.BaseSize() + 20 + Me.Options.Size() + Me.Payload.Size())
-
-            Return total
+            Return MyBase.BaseSize() + 20 + Me.Options.Size() + Me.Payload.Size()
         End Function
 
         ' ----------------------------------------------------------------
@@ -1935,12 +1871,8 @@ Done:   Return result
 
         ' ----------------------------------------------------------------
         Public Overrides Function Size() As Integer
-            Dim total As Integer
-
             ' Layers, Zoom, Scale and Duration make 16 fixed bytes.
-            total = (MyBase.BaseSize() + (4 << 2) + Me.Placements.Size() + Me.Script.Size())
-
-            Return total
+            Return MyBase.BaseSize() + 16 + Me.Placements.Size() + Me.Script.Size()
         End Function
 
         ' ----------------------------------------------------------------
@@ -1984,12 +1916,8 @@ Done:   Return result
 
         ' ----------------------------------------------------------------
         Public Overrides Function Size() As Integer
-            Dim total As Integer
-
             ' Six UInt32 values make 24 fixed bytes.
-            total = (MyBase.BaseSize() + (6 << 2) + Me.Backdrop.Size() + Me.Title.Size())
-
-            Return total
+            Return MyBase.BaseSize() + 24 + Me.Backdrop.Size() + Me.Title.Size()
         End Function
 
         ' ----------------------------------------------------------------
