@@ -59,12 +59,12 @@ Partial Public NotInheritable Class LayoutLoader
 
         ' A screen smaller than this mode's minimum is rejected before the file is opened. Release
         ' still runs at Finish.
-        If (
+        If Not (
                       resolution.Width >= minimumSizes(mode).Width AndAlso
                       (resolution.Height >= minimumSizes(mode).Height)
-                      ) = False Then GoTo Finish
+                      ) Then GoTo Finish
 
-        If Me.LoadFile(path) = False Then GoTo Finish
+        If Not Me.LoadFile(path) Then GoTo Finish
 
         Dim modes As New List(Of Size)
         Dim lastIndex, index As Integer
@@ -78,7 +78,7 @@ Partial Public NotInheritable Class LayoutLoader
         For index = 0 To lastIndex
             name = Me.elements.Get(index).Name.Value
 
-            If name.StartsWith(EncodedStrings.LoadString(-503796496), StringComparison.Ordinal) = True Then
+            If name.StartsWith(EncodedStrings.LoadString(-503796496), StringComparison.Ordinal) Then
                 separator = name.IndexOf("x"c)
 
                 ' The width is taken from character 1 up to the first "x", and the height from
@@ -156,7 +156,7 @@ Finish:
                                     ByVal disposing As Boolean
                                 )
         ' elements is the marker of loaded state, so calling Release again does nothing.
-        If Me.elements Is Nothing = False Then
+        If Me.elements IsNot Nothing Then
             Me.header = Nothing
             Me.records = Nothing
             Me.footer = Nothing
@@ -186,7 +186,7 @@ Finish:
                 stream = Nothing
             End Try
 
-            If stream Is Nothing = False Then
+            If stream IsNot Nothing Then
                 Using stream
 
                     If stream.Length >= minimumLength Then
@@ -355,7 +355,7 @@ Fail:
             stream = Nothing
         End Try
 
-        If stream Is Nothing = False Then
+        If stream IsNot Nothing Then
             Using stream
                 Dim writer As New BinaryWriter(stream)
 
