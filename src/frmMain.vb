@@ -50,8 +50,8 @@ Public Class frmMain
 			End If
 		Next
 
-		For Each de As KeyValuePair(Of String, String) In resolutionsFiltered
-			CbResolution.Items.Add(de.Value)
+		For Each entry As KeyValuePair(Of String, String) In resolutionsFiltered
+			CbResolution.Items.Add(entry.Value)
 		Next
 
 		' The file dialog starts in the launcher's folder. BttnPath_Click later moves it to the
@@ -299,8 +299,8 @@ Public Class frmMain
 	Private Sub FillLocalIps()
 
 		Dim hostName As String = Dns.GetHostName()
-		Dim ipAddress As IPHostEntry = Dns.GetHostEntry(hostName)
-		Dim addresses As IPAddress() = ipAddress.AddressList
+		Dim hostEntry As IPHostEntry = Dns.GetHostEntry(hostName)
+		Dim addresses As IPAddress() = hostEntry.AddressList
 
 		Dim hasLoopback As Boolean
 		Dim items As ComboBox.ObjectCollection = CbLocalIp.Items
