@@ -97,7 +97,7 @@ Public NotInheritable Class HelperUtilities
         End SyncLock
         Return builder.ToString()
     End Function
-    Protected Overrides Sub Release(ByVal e As Boolean)
+    Protected Overrides Sub Release(ByVal disposing As Boolean)
         For Each listener As ListenerBase In listeners
             listener.Stop()
         Next
