@@ -20,21 +20,21 @@ Public NotInheritable Class EncodedStrings
                 Dim delimiter As String = LoadString(-503799310)
                 Return "640x480" & delimiter & "800x600" & delimiter & "1024x768" & delimiter & "1280x1024"
             ' Default resolution: two numbers around the separator, at most 9 characters
-            ' (frmMain.vb:134, 473-482).
+            ' (frmMain.vb:135, 470-479).
             Case -503797278
                 Return "800x600"
             ' An IPv4 address as IPAddress.ToString writes it, always on this machine
-            ' (frmMain.vb:318, 327).
+            ' (frmMain.vb:315, 324).
             Case -503796824
                 Return "127.0.0.1"
-            ' The system's directory separator (frmMain.vb:529-530).
+            ' The system's directory separator (frmMain.vb:526-527).
             Case -503799139
                 Return IO.Path.DirectorySeparatorChar.ToString()
             ' Control Names: BttnPath_Click takes Substring(4) of a path button's Name and
             ' BttnClearPath_Click Substring(9) of a clear button's Name, and prefix it with
-            ' -503802851 to find the label (frmMain.vb:986, 1037). The key after the head is the
+            ' -503802851 to find the label (frmMain.vb:982, 1033). The key after the head is the
             ' same in the three Names of one path; -503802857 stands in the keys of the labels
-            ' whose dialog presets -503802846 (frmMain.vb:998).
+            ' whose dialog presets -503802846 (frmMain.vb:994).
             Case -503803523, -503803401, -503800265, -503803882, -503803409, -503800274, -503803664
                 Return Placeholder(id).Substring(0, 4) & PathKey(id)
             Case -503800189, -503803617, -503800228, -503803828, -503803456, -503800318, -503803681
@@ -43,7 +43,7 @@ Public NotInheritable Class EncodedStrings
                 Return LoadString(-503802851) & PathKey(id)
             Case -503802857
                 Return "+"
-            ' Completes a file-dialog Filter, description then pattern (frmMain.vb:1009).
+            ' Completes a file-dialog Filter, description then pattern (frmMain.vb:1005).
             Case -503802780
                 Return Placeholder(id) & "|*"
             ' IniFile: the trimmed characters hold no marker (IniFile.vb:40); one-character
@@ -71,7 +71,7 @@ Public NotInheritable Class EncodedStrings
             Case -503793195
                 Return "\" & Placeholder(id) & "\s\"
             ' Hex of at least 8 bytes whose first byte Xor &HEC is 7, the key length that
-            ' ClientSessionStore.vb:293-299 reads from it.
+            ' ClientSessionStore.vb:292-298 reads from it.
             Case -503799479
                 Return "EB50379947900000"
             ' Hex: the list key (ClientSessionStore.vb:20, 218) and the chat salt
@@ -85,7 +85,7 @@ Public NotInheritable Class EncodedStrings
             ' At least 16 UTF-8 bytes, the chat key (EncryptedSession.vb:19, 42).
             Case -503796106
                 Return Placeholder(id) & Placeholder(id)
-            ' The ":"c that PurgeServers rebuilds the server key with (ClientSessionStore.vb:111, 249).
+            ' The ":"c that PurgeServers rebuilds the server key with (ClientSessionStore.vb:111, 248).
             Case -503792159
                 Return ":"
         End Select
