@@ -455,9 +455,9 @@ Public Class frmMain
 		launch.ServiceHosts.Gamespy = TxtGamespy.Text
 		launch.ServiceHosts.Http = TxtHttp.Text
 		launch.ServiceHosts.Irc = TxtIrc.Text
-		' Both arrays are indexed by role value and read as Folders(Role) & FileNames(Role) in LaunchApplication.
-		' A cleared path gives empty strings here, so the joined path fails File.Exists and only a
-		' beep results.
+		' Both arrays are indexed by role value and read as Folders(Role) & FileNames(Role) in
+		' LaunchApplication. A cleared path gives empty strings here, so the joined path fails
+		' File.Exists and only a beep results.
 		launch.FileNames = New String() {Nothing, GetFileName(LblPathClient1.Text), GetFileName(LblPathClientEaw.Text), GetFileName(LblPathClientOp.Text), GetFileName(LblPathClient3.Text), Nothing, String.Empty, GetFileName(LblPathServerEaw.Text), GetFileName(LblPathServerOp.Text), GetFileName(LblPathServer3.Text)}
 		launch.Folders = New String() {Nothing, GetDirectory(LblPathClient1.Text), GetDirectory(LblPathClientEaw.Text), GetDirectory(LblPathClientOp.Text), GetDirectory(LblPathClient3.Text), Nothing, String.Empty, GetDirectory(LblPathServerEaw.Text), GetDirectory(LblPathServerOp.Text), GetDirectory(LblPathServer3.Text)}
 
@@ -803,7 +803,7 @@ Public Class frmMain
 
 				End If
 
-				' reset status segment
+				' write the options into the program's files
 				launched = AppContext.Launch.WriteGameFiles()
 
 				If launched Then
